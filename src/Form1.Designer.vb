@@ -323,6 +323,7 @@ Partial Class Form1
         'ListView1
         '
         Me.ListView1.CheckBoxes = True
+        Me.ListView1.MultiSelect = False
         Me.ListView1.Columns.Add(Me.ColumnHeader1)
         Me.ListView1.Columns.Add(Me.ColumnHeader2)
         Me.ListView1.ContextMenu = Me.ContextMenu1
@@ -362,6 +363,7 @@ Partial Class Form1
         'ListView2
         '
         Me.ListView2.CheckBoxes = True
+        Me.ListView2.MultiSelect = False
         Me.ListView2.Columns.Add(Me.ColumnHeader3)
         Me.ListView2.Columns.Add(Me.ColumnHeader4)
         Me.ListView2.ContextMenu = Me.ContextMenu1

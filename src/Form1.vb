@@ -406,14 +406,13 @@ Public Class Form1
         Dim a
         a = e.Index
         rs.AbsolutePosition = a + 1
-        ' Checking an item in the current list moves its record into the archive. The row leaves
-        ' the list and rs is reopened, since the record no longer matches the current query.
-        If ListView1.Items.Item(a).Checked = True Then
+        ' Checking an item in the current list moves its record into the archive. ItemCheck comes
+        ' before the item changes, so the new state is in e. The lists and rs are reloaded once the
+        ' check has finished, since the record no longer matches the current query.
+        If e.NewValue = CheckState.Checked Then
             rs.Fields.Item("archiv").Value = True
             rs.Update()
-            ListView1.Items.RemoveAt(a)
-            rs.Close()
-            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv, cn, 3)
+            BeginInvoke(New MethodInvoker(AddressOf openDB))
         End If
         Power = True
     End Sub
@@ -462,12 +461,10 @@ Public Class Form1
         Dim a
         a = e.Index
         rs.AbsolutePosition = a + 1
-        If ListView2.Items.Item(a).Checked = False Then
+        If e.NewValue = CheckState.Unchecked Then
             rs.Fields.Item("archiv").Value = False
             rs.Update()
-            ListView2.Items.RemoveAt(a)
-            rs.Close()
-            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv, cn, 3)
+            BeginInvoke(New MethodInvoker(AddressOf openDB))
         End If
         Power = True
     End Sub
