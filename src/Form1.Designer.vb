@@ -611,6 +611,8 @@ Partial Class Form1
         '
         Me.ToolBar1.Buttons.Add(Me.ToolBarButton1)
         Me.ToolBar1.ImageList = Me.ImageList1
+        ' The device shows the toolbar in its menu bar; here it lies at the bottom, over the tabs.
+        Me.ToolBar1.Dock = System.Windows.Forms.DockStyle.Bottom
         '
         'ToolBarButton1
         '
@@ -686,8 +688,8 @@ Partial Class Form1
         Me.Controls.Add(Me.Panel3)
         Me.Controls.Add(Me.Panel2)
         Me.Controls.Add(Me.Panel1)
-        Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.ToolBar1)
+        Me.Controls.Add(Me.TabControl1)
         Me.Menu = Me.MainMenu1
         Me.MinimizeBox = False
         Me.Text = "Tägl. Aufgaben"

@@ -167,8 +167,9 @@ Public Class Form1
         ListView1.Items.Clear()
         ListView2.Items.Clear()
         Refresh()
-        ListView1.Visible = False
-        ListView2.Visible = False
+        ' The lists hold their painting while they are rebuilt (a hidden Mono list drops its headers).
+        ListView1.BeginUpdate()
+        ListView2.BeginUpdate()
         TextBox1.Text = ""
         TextBox2.Text = ""
         rs = New InTheHand.AdoceNet.Recordset
@@ -221,8 +222,8 @@ Public Class Form1
             If TabControl1.SelectedIndex = 0 Then ListView1.Items.Item(0).Selected = True
             If TabControl1.SelectedIndex = 1 Then ListView2.Items.Item(0).Selected = True
         End If
-        ListView1.Visible = True
-        ListView2.Visible = True
+        ListView1.EndUpdate()
+        ListView2.EndUpdate()
         mouse(0)
     End Sub
     Sub rsOpen()
