@@ -936,7 +936,7 @@ Public Class Form1
         On Error Resume Next
         If VersionOS() <= 2003 Then Exit Sub
         Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
+        Xd = e.Index
         MsgBox("#" & Xd)
         Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
@@ -948,7 +948,8 @@ Public Class Form1
         rs.Fields.Item("archiv").Value = True
         rs.Update()
         itm.Delete()
-        ListView3.Items.RemoveAt(Xd)
+        ' ItemCheck comes before the item changes, so the row leaves the list once the check has finished.
+        BeginInvoke(New Action(Of Integer)(AddressOf ListView3.Items.RemoveAt), Xd)
         itm.Dispose()
         outlookApp.Dispose()
     End Sub
