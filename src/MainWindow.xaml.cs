@@ -262,6 +262,10 @@ public partial class MainWindow : Window
         }
     }
 
+    // The expander's DataContext is the CollectionViewGroup it shows; its Name is the group key.
+    private static string? GetGroupName(Expander? expander) =>
+        (expander?.DataContext as System.Windows.Data.CollectionViewGroup)?.Name?.ToString();
+
     private void StoreGroupExpansionState(Expander? expander, bool collapsed)
     {
         if (_isApplyingGroupExpansionState) return;

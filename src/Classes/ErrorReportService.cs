@@ -23,11 +23,11 @@ public sealed class ErrorReportService
     private static readonly HttpClient _httpClient = new() { Timeout = TimeSpan.FromSeconds(10) };
     private static readonly JsonSerializerOptions _jsonOptions = new() { WriteIndented = false };
 
-    private const string ReportEndpointUrl = "https://errorreporting.example/aufgaben/";
-    private const string AppId = "YOUR_APP_ID";
+    private const string ReportEndpointUrl = AppConfig.ErrorReportingUrl;
+    private const string AppId = AppConfig.ErrorReportingAppId;
 
     // Geheimer Schlüssel - muss mit dem Wert auf dem Server übereinstimmen
-    private const string AppSecret = "YOUR_APP_SECRET";
+    private const string AppSecret = AppConfig.ErrorReportingHmacSecret;
     private const int MaxPayloadBytes = 65_536; // 64 KB
 
     /// <summary>

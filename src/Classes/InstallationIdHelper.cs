@@ -9,7 +9,7 @@ namespace Aufgaben.Classes;
 /// </summary>
 public static class InstallationIdHelper
 {
-    // AppData\Roaming\RALRONOR!\Aufgaben\installation.id
+    // AppData\Roaming\PSST!\Aufgaben\installation.id
     private static string? _cached;
 
     /// <summary>
@@ -17,7 +17,7 @@ public static class InstallationIdHelper
     /// </summary>
     private static string FilePath { get; } = Path.Combine(
         Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-        "RALRONOR!", "Aufgaben",
+        "PSST!", "Aufgaben",
         "installation.id");
 
     /// <summary>

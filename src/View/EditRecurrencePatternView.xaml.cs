@@ -20,6 +20,22 @@ namespace Aufgaben.View
         private RecurrenceType _selectedRecurrenceType;
         private WeekDayPositionInMonth _selectedWeekdayPosition;
         private MonthlyWeekdaySelection _selectedWeekdayInMonth;
+
+        public EditRecurrencePatternView()
+        {
+            InitializeComponent();
+            RecurrenceTypes = Enum.GetValues<RecurrenceType>().ToList();
+            WeekdayPositions = Enum.GetValues<WeekDayPositionInMonth>().ToList();
+            WeekdaysForMonth = Enum.GetValues<MonthlyWeekdaySelection>().ToList();
+            SelectedWeekdays = new SelectedWeekdays();
+            // Matches what SetSelectedRecurrenceType gives for the default type None.
+            WeekdaysVisibility = Visibility.Collapsed;
+            MonthDetailsVisibility = Visibility.Collapsed;
+            // Set last: the lists and SelectedWeekdays raise no change notification.
+            DataContext = this;
+            Loaded += EditRecurrenceView_Loaded;
+        }
+
         public int DayOfMonth
         {
             get => _dayOfMonth;

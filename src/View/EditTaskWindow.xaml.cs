@@ -26,10 +26,13 @@ namespace Aufgaben.View
                 _removeFollowUp != null && followUp != null);
         }
 
+        private TaskItem? _taskItem;
+
         /// <summary>
-        /// Mutable task the view edits.
+        /// Mutable task the view edits. Set after construction, so the change is raised for the
+        /// details view's binding.
         /// </summary>
-        public TaskItem? TaskItem { get; set; }
+        public TaskItem? TaskItem { get => _taskItem; set => SetProperty(ref _taskItem, value); }
 
         public ICommand AddFollowUpForTaskCommand { get; }
         public ICommand RemoveFollowUpForTaskCommand { get; }
