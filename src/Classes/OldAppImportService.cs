@@ -58,7 +58,7 @@ namespace Aufgaben.Classes
                 Title = old.Title ?? "",
                 Notes = old.Details ?? "",
                 CreatedDate = System.DateTimeOffset.Now,
-                Status = old.Done ? AufgabenStatus.Finished : AufgabenStatus.Active,
+                Status = old.Done ? AufgabenStatus.Fertig : AufgabenStatus.Aktiv,
                 FinishedAtDate = (old.Done && old.FinishedAtDate.Year > 1) ? (System.DateTime?)old.FinishedAtDate : null,
                 Priority = old.Prio switch
                 {

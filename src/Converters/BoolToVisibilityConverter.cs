@@ -5,6 +5,9 @@ using System.Windows;
 
 namespace Aufgaben.Converters
 {
+    /// <summary>
+    /// Wandelt einen bool-Wert in ein Visibility-Wert um: true wird zu Visibility.Visible, false zu Visibility.Collapsed.
+    /// </summary>
     public class BoolToVisibilityConverter : BaseValueConverter<BoolToVisibilityConverter>
     {
         public override object Convert(object value, Type targetType, object parameter, CultureInfo culture)

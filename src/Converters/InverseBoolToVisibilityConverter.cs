@@ -5,6 +5,9 @@ using System.Windows;
 
 namespace Aufgaben.Converters
 {
+    /// <summary>
+    /// Wandelt einen bool-Wert in ein Visibility-Wert um: true wird zu Visibility.Collapsed, false zu Visibility.Visible.
+    /// </summary>
     public class InverseBoolToVisibilityConverter : BaseValueConverter<InverseBoolToVisibilityConverter>
     {
         public override object Convert(object value, Type targetType, object parameter, CultureInfo culture)

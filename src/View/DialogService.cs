@@ -97,7 +97,7 @@ namespace Aufgaben.View
         }
 
         /// <summary>Zeigt den Einstellungsdialog und gibt TasksImported zurück.</summary>
-        public bool ShowSettingsDialog(ISettingsRepository repository, Settings settings, ITaskRepository taskRepository, UpdateService updateService)
+        public bool ShowSettingsDialog(ISettingsRepository repository, Settings settings, ITaskRepository taskRepository, UpdateService? updateService)
         {
             // Modal; TasksImported is read only after ShowDialog returns, so the caller learns
             // whether the task list must be reloaded.

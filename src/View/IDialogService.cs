@@ -6,6 +6,9 @@ using Aufgaben.Model;
 namespace Aufgaben.View;
 
 /// <summary>
+/// Abstrahiert Benutzer-Dialoge (Ja/Nein-Bestätigungen, Informationen, Warnungen,
+/// Einstellungen, Tag-Verwaltung, Vorlagen-Manager, Über-Dialog, Update-Prüfung),
+/// damit ViewModels nicht direkt auf System.Windows.MessageBox angewiesen sind.
 /// Tag and template dialogs receive callbacks rather than repositories, so reading and changing
 /// data stays with the caller.
 /// </summary>
@@ -21,22 +24,27 @@ public interface IDialogService
 
     void ShowAboutDialog(IEnumerable<TaskItem> tasks);
 
-    bool ShowSettingsDialog(ISettingsRepository repository, Settings settings, ITaskRepository taskRepository, UpdateService updateService);
+    bool ShowSettingsDialog(ISettingsRepository repository, Settings settings, ITaskRepository taskRepository, UpdateService? updateService);
 
+    /// <summary>
+    /// Tag operations arrive as callbacks, so the dialog never touches the repository;
+    /// getTagsWithCount is a function so counts can be read again after rename or delete.
+    /// </summary>
     void ShowTagManagerDialog(
-        Func<IEnumerable<(string Name, int Count)>> getTagsWithCount,
+        Func<IEnumerable<(string Tag, int Count)>> getTagsWithCount,
         Action<string, string> renameTag,
         Action<string> deleteTag,
         Func<string, string> getTagColor,
         Action<string, string> setTagColor);
 
     /// <summary>
-    /// Nullable result: null means no name came back.
+    /// Returns null when no tag is entered; taskCount is the number of tasks the tag will apply to.
     /// </summary>
     string? ShowTagNameDialog(int taskCount);
 
     /// <summary>
-    /// isNameTaken lets the dialog test a candidate name before returning it.
+    /// Returns null when no name is chosen; isNameTaken lets the dialog reject duplicate template
+    /// names before returning.
     /// </summary>
     string? ShowTemplateNameDialog(string suggestedName, Func<string, bool> isNameTaken);
 

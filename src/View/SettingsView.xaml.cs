@@ -32,7 +32,7 @@ namespace Aufgaben.View
             }
         }
 
-        public void SetRepository(Model.ISettingsRepository settingsRepository, Model.Settings settings, Model.ITaskRepository taskRepository, Classes.UpdateService updateService)
+        public void SetRepository(Model.ISettingsRepository settingsRepository, Model.Settings settings, Model.ITaskRepository taskRepository, Classes.UpdateService? updateService)
         {
             _repository = settingsRepository;
             _settings = settings;

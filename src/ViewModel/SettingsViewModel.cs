@@ -252,7 +252,7 @@ namespace Aufgaben.ViewModel
 
         public bool IsUpdateFeatureAvailable => _updateService != null;
 
-        public void SetUpdateService(UpdateService updateService)
+        public void SetUpdateService(UpdateService? updateService)
         {
             _updateService = updateService;
             // The view binds to IsUpdateFeatureAvailable, and the command's CanExecute depends on
