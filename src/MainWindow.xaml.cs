@@ -30,9 +30,9 @@ public partial class MainWindow : Window
     private TrayIconManager? _trayIconManager;
     private bool _isExiting;
     private Settings? _settings;
-    private string? _settingsDatabaseFileName;
+    private string? _settingsDatabaseFileName = "Settings.db";
     private string? _settingsDatabasePath;
-    private string? _tasksDatabaseFileName = null;
+    private string? _tasksDatabaseFileName = "Tasks.db";
     private string? _tasksDatabasePath;
     private readonly string? _dataDirectoryOverride;
     private const int DefaultBackupCount = 5;
@@ -261,6 +261,10 @@ public partial class MainWindow : Window
             _isApplyingGroupExpansionState = false;
         }
     }
+
+    // The group expander's DataContext is the list's CollectionViewGroup; its name identifies the group.
+    private static string? GetGroupName(Expander? expander) =>
+        (expander?.DataContext as System.Windows.Data.CollectionViewGroup)?.Name?.ToString();
 
     private void StoreGroupExpansionState(Expander? expander, bool collapsed)
     {

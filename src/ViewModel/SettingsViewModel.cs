@@ -134,7 +134,7 @@ namespace Aufgaben.ViewModel
 
             return Path.Combine(
                 Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-                "RALRONOR!", "Aufgaben", "Backups");
+                "PSST!", "Aufgaben", "Backups");
         }
         #endregion
 
