@@ -128,7 +128,6 @@ namespace Aufgaben.ViewModel
             task ??= SelectedItems.FirstOrDefault();
             if (task is null) return;
             var window = new EditTaskWindow { TaskItem = task, Owner = ActiveWindow() };
-            window.AufgabenDetailsView.TaskItem = task;
             window.AufgabenDetailsView.Settings = Settings;
             window.AufgabenDetailsView.DialogService = new DialogService(window);
             if (_allTasks is not null && _addFollowUp is not null && _removeFollowUp is not null)
