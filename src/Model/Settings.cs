@@ -124,7 +124,7 @@ public class Settings : ViewModelBase
     /// An auto-property with no change notification: a new value reaches storage but bound views
     /// are not told. Null means no saved placement.
     /// </summary>
-    public WindowSettings? MainViewWindowSettings { get; set; } = null;
+    public WindowSettings? MainViewWindowSettings { get; set; }
 
     private bool _isFirstStart = true;
 
