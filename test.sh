@@ -27,7 +27,5 @@ mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.consol
   tests/App.Tests/bin/Debug/net48/App.Tests.dll -noshadow -parallel none
 
 # PSST! Aufgabenverwaltung (C#, WPF: builds here; its WPF-free code is tested)
-if [ -f src/Aufgaben.csproj ]; then
-  dotnet build src/Aufgaben.csproj -nologo -v q
-  dotnet test tests/Aufgaben.Tests/Aufgaben.Tests.csproj -nologo -v q
-fi
+dotnet build src/Aufgaben.csproj -nologo -v q
+dotnet test tests/Aufgaben.Tests/Aufgaben.Tests.csproj -nologo -v q
