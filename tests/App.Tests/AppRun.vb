@@ -6,6 +6,12 @@ Namespace Aufgaben
 ''' runs a script on the running form, then closes it. Every dialog the program opens meanwhile
 ''' (MsgBox, InputBox) is answered as a user would: by clicking the button queued with Answer,
 ''' or OK when none is queued. Dialogs keeps the caption and text of each dialog, in order.
+''' Tests run one at a time in one folder: begin with Clean() for a first start, e.g.
+'''   AppRun.Clean()
+'''   Dim run = AppRun.Start(Sub(r)
+'''                              r.Answer("Yes")               ' for the MsgBox the click opens
+'''                              r.Form.MenuItem21.PerformClick()
+'''                          End Sub)
 ''' </summary>
 Public Class AppRun
     Public Property Form As Form1
@@ -90,11 +96,12 @@ Public Class AppRun
         Next
     End Sub
 
-    ' Mono's message box draws its text itself and keeps it in a field.
+    ' Mono's message box draws its text itself and keeps it in a field; an InputBox shows it in a label.
     Private Shared Function DialogText(ByVal d As Form) As String
         Dim f = d.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
             FirstOrDefault(Function(x) x.FieldType Is GetType(String) AndAlso x.Name.Contains("text"))
-        Return If(f Is Nothing, "", CStr(f.GetValue(d)))
+        If f Is Nothing Then Return String.Join(" ", Controls(d).OfType(Of Label)().Select(Function(l) l.Text))
+        Return CStr(f.GetValue(d))
     End Function
 End Class
 End Namespace
