@@ -67,13 +67,13 @@ namespace Aufgaben.View
             // Resolved once at construction. Falls back to the system window brush when the
             // resource is missing or is not a Brush.
             PopupBackgroundBrush = Application.Current.Resources["ApplicationBackgroundBrush"] as Brush ?? SystemColors.WindowBrush;
-            StatusOptions = new List<AufgabenStatus>();
-
-            InitializeComponent();
+            // Set before InitializeComponent: the XAML binds them by element name and they raise
+            // no change notification.
             EditRecurrenceCommand = new RelayCommand(EditRecurrence);
-
             StatusOptions = Enum.GetValues(typeof(AufgabenStatus)).Cast<AufgabenStatus>().ToList();
             FollowUpOffsetUnits = Enum.GetValues(typeof(FollowUpOffsetUnit)).Cast<FollowUpOffsetUnit>().ToList();
+
+            InitializeComponent();
         }
 
         /// <summary>

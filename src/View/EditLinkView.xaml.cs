@@ -17,8 +17,9 @@ namespace Aufgaben.View
         public EditLinkView()
         {
             InitializeComponent();
-            DataContext = this;
             Link = new Link();
+            // Set after the property: it raises no change notification for the bindings.
+            DataContext = this;
         }
         /// <summary>
         /// Edit mode: works on a copy, so cancelling leaves the caller's Link unchanged; the caller
@@ -27,13 +28,13 @@ namespace Aufgaben.View
         public EditLinkView(Link link)
         {
             InitializeComponent();
-            DataContext = this;
             if (link == null)
             {
                 throw new ArgumentNullException(nameof(link), "Der Link darf nicht null sein.");
             }
             Link = new ();
             Link.UpdateFrom(link);
+            DataContext = this;
             this.Title = "Link bearbeiten";
         }
         public Link Link { get; set; }

@@ -14,8 +14,9 @@ namespace Aufgaben.View
         public EditStepView()
         {
             InitializeComponent();
-            DataContext = this;
             TaskStep = new TaskStep();
+            // Set after the property: it raises no change notification for the bindings.
+            DataContext = this;
         }
         /// <summary>
         /// Edits a copy of the step so that cancelling discards changes; the caller reads TaskStep
@@ -24,13 +25,13 @@ namespace Aufgaben.View
         public EditStepView(TaskStep step)
         {
             InitializeComponent();
-            DataContext = this;
             if (step == null)
             {
                 throw new ArgumentNullException(nameof(step), "Der Schritt darf nicht null sein.");
             }
             TaskStep = new();
             TaskStep.UpdateFrom(step);
+            DataContext = this;
             this.Title = "Schritt bearbeiten";
         }
         /// <summary>Der zu bearbeitende Schritt.</summary>
