@@ -81,7 +81,7 @@ namespace Aufgaben.Classes
             if (_settings is not null &&
                 DateTime.Now - _settings.LastUpdateCheck < TimeSpan.FromDays(_settings.UpdateCheckIntervalDays))
                 return;
-            if (await CheckCoreAsync(honourIgnoredVersion: true) == UpdateCheckResult.UpdateFound)
+            if (await CheckCoreAsync(honourIgnoredVersion: true) == UpdateCheckResult.UpdateFound && State == UpdateState.Idle)
                 await StartDownloadAsync();
         }
 
@@ -92,7 +92,7 @@ namespace Aufgaben.Classes
         public async Task<UpdateCheckResult> CheckNowAsync()
         {
             var result = await CheckCoreAsync(honourIgnoredVersion: false);
-            if (result == UpdateCheckResult.UpdateFound && State != UpdateState.Ready)
+            if (result == UpdateCheckResult.UpdateFound && State == UpdateState.Idle)
                 _ = StartDownloadAsync();
             return result;
         }
@@ -195,6 +195,8 @@ namespace Aufgaben.Classes
             if (string.IsNullOrWhiteSpace(url))
                 return UpdateCheckResult.NotConfigured;
 
+            var previousState = State;
+            var previousVersion = AvailableUpdate?.Version;
             ErrorMessage = null;
             SetState(UpdateState.Checking);
             UpdateManifest? manifest;
@@ -219,11 +221,12 @@ namespace Aufgaben.Classes
                 return UpdateCheckResult.NoUpdateAvailable;
             }
 
-            // A version already downloaded stays ready; a new one replaces it.
-            var alreadyReady = State == UpdateState.Ready && AvailableUpdate?.Version == manifest.Version;
-            if (!alreadyReady) _downloadedFile = null;
+            // A version already downloading or downloaded keeps that state; a new one (Idle) is
+            // downloaded by the caller.
+            var sameVersion = previousVersion == manifest.Version && previousState is (UpdateState.Downloading or UpdateState.Ready);
+            if (!sameVersion) _downloadedFile = null;
             AvailableUpdate = manifest;
-            SetState(alreadyReady ? UpdateState.Ready : UpdateState.Idle);
+            SetState(sameVersion ? previousState : UpdateState.Idle);
             return UpdateCheckResult.UpdateFound;
         }
 
