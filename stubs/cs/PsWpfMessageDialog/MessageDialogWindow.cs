@@ -41,6 +41,7 @@ public class MessageDialogWindow : Window
             doNotShowAgain = new CheckBox { Content = doNotShowAgainOptions.Text, IsChecked = doNotShowAgainOptions.IsChecked, VerticalAlignment = VerticalAlignment.Center, Margin = new Thickness(0, 0, 16, 0) };
             DockPanel.SetDock(doNotShowAgain, Dock.Left);
             bottom.Children.Add(doNotShowAgain);
+            Closed += (_, _) => doNotShowAgainOptions.IsChecked = doNotShowAgain.IsChecked == true;
         }
         var buttonPanel = new StackPanel { Orientation = Orientation.Horizontal };
         DockPanel.SetDock(buttonPanel, Dock.Right);
@@ -53,7 +54,6 @@ public class MessageDialogWindow : Window
             button.Click += (_, _) =>
             {
                 Result = result;
-                if (doNotShowAgainOptions is not null) doNotShowAgainOptions.IsChecked = doNotShowAgain!.IsChecked == true;
                 Close();
             };
             buttonPanel.Children.Add(button);
