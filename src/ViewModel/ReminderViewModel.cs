@@ -60,9 +60,10 @@ namespace Aufgaben.ViewModel
             SnoozeCommand = new RelayCommand<TaskItem>(task => Snooze(task, SelectedSnoozePeriod.Zeitraum), task => Targets(task).Count > 0);
             SnoozeCustomCommand = new RelayCommand<TaskItem>(SnoozeCustom, task => Targets(task).Count > 0);
             DoneCommand = new RelayCommand<TaskItem>(task => ForEachTarget(task, t => t.CompleteTask()), task => Targets(task).Count > 0);
+            // Like the main view's command: one task, the row's own, and only one with follow-ups.
             DoneWithFollowUpsCommand = new RelayCommand<TaskItem>(
-                task => ForEachTarget(task, t => _setDoneWithFollowUps!(t)),
-                task => _setDoneWithFollowUps != null && Targets(task).Any(t => t.FollowUpTaskId.HasValue));
+                task => _setDoneWithFollowUps!(task!),
+                task => _setDoneWithFollowUps != null && task?.FollowUpTaskId is not null);
             EditCommand = new RelayCommand<TaskItem>(Edit, task => task != null || SelectedItems.Count == 1);
         }
 
@@ -90,7 +91,7 @@ namespace Aufgaben.ViewModel
 
         public ICommand DoneCommand { get; }
 
-        /// <summary>Finishes the task and drops its follow-up chain, as in the main view.</summary>
+        /// <summary>Finishes the row's task and drops its follow-up chain, as in the main view.</summary>
         public ICommand DoneWithFollowUpsCommand { get; }
 
         /// <summary>Opens the task in EditTaskWindow, with follow-up editing.</summary>
