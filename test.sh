@@ -13,10 +13,12 @@ if [ ${#need[@]} -gt 0 ]; then
 fi
 
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &
-  trap 'kill $! 2>/dev/null || true' EXIT
-  export DISPLAY=:99
-  sleep 2
+  # Xvfb picks a free display and writes its number once it is ready.
+  exec 3< <(Xvfb -displayfd 1 -screen 0 1024x768x24 2>/dev/null)
+  xvfb=$!
+  read -r -u 3 n
+  trap 'kill $xvfb 2>/dev/null || true' EXIT
+  export DISPLAY=":$n"
 fi
 export MONO_IOMAP=all
 
