@@ -127,9 +127,9 @@ Public Class OutlookJobsTests
     End Sub
 
     <Fact>
-    Public Sub NeuOnTheOutlookTabMakesATaskOnThePickedDate()
-        Tasks()
-        AppRun.Start(
+    Public Sub NeuOnTheOutlookTabMakesATaskOnThePickedDateAndRefusesAFourthInShareMode()
+        Tasks({"A", 0, "a"}, {"B", 1, "b"})
+        Dim run = AppRun.Start(
             Sub(r)
                 Dim f = r.Form
                 Outlook(r)
@@ -139,10 +139,14 @@ Public Class OutlookJobsTests
                 Assert.True(f.Panel1.Visible)
                 Raise(f.MonthCalendar1, "OnDateSelected", New DateRangeEventArgs(Today.AddDays(2), Today.AddDays(2)))
                 Assert.False(f.Panel1.Visible)
-                Assert.Equal({Day(2) & "|Anruf|4"}, AppRun.Rows(f.ListView3))
+                Assert.Equal(Day(2) & "|Anruf|4", AppRun.Rows(f.ListView3)(2))
+                f.MenuItem1.PerformClick()
+                Assert.False(f.Panel4.Visible)
             End Sub)
-        Dim task = New OutlookApplication().Tasks.Items.Cast(Of Task)().Single()
-        Assert.Equal({"Anruf", Today.AddDays(2), Today.AddDays(2)}, {task.Subject, task.StartDate, task.DueDate})
+        Dim task = New OutlookApplication().Tasks.Items.Cast(Of Task)().Single(Function(t) t.Subject = "Anruf")
+        Assert.Equal({Today.AddDays(2), Today.AddDays(2)}, {task.StartDate, task.DueDate})
+        Assert.Equal(3, New OutlookApplication().Tasks.Items.Count)
+        Assert.StartsWith(app & ": Shareware", run.Dialogs.Last())
         Assert.Equal(Day(0) & "|Sample|Note-Field...", Records(False))
     End Sub
 
