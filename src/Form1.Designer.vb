@@ -683,6 +683,8 @@ Partial Class Form1
         '
         'Form1
         '
+        ' At Mono's default 8.25 points the 20-pixel buttons draw no text; at 8 they do.
+        Me.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.0!)
         Me.ClientSize = New System.Drawing.Size(938, 453)
         Me.Controls.Add(Me.Panel4)
         Me.Controls.Add(Me.Panel3)
