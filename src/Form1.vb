@@ -176,9 +176,6 @@ Public Class Form1
         cn = New InTheHand.AdoceNet.Connection
         cn.Open(dropfile)
         rsOpen()
-        ' The search text is used by this one query only. The next reload shows all records again
-        ' unless a new search is started.
-        Such = ""
         Dim i, datum, d, dat, subj, z
         z = rs.Count
         ' In Share mode only the first three rows are listed.

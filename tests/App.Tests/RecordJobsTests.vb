@@ -12,6 +12,7 @@ Public Class RecordJobsTests
     ''' <summary>A started program folder whose database holds only these records.</summary>
     Private Shared Sub Records(ByVal ParamArray recs As Object()())
         AppRun.Clean()
+        Such = "" ' a search holds until "Alles anzeigen", and the module outlives one run here
         AppRun.Start()
         Dim db As New Connection, del As New Recordset
         db.Open(apath() & "aufgaben.cdb")
@@ -262,6 +263,27 @@ Public Class RecordJobsTests
                 f.MenuItem9.PerformClick()
                 f.Button6.PerformClick()
                 Assert.Equal("Milk bread,Milk,Tea", Subjects(f.ListView1))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ASearchHoldsUntilAllesAnzeigenSoErledigtKeepsListAndRecordsInStep()
+        Records({"A", 0, False, "a"}, {"B", 1, False, "b x"}, {"C", 2, False, "c x"})
+        AppRun.Start(
+            Sub(r)
+                Dim f = r.Form
+                f.MenuItem9.PerformClick()
+                f.TextBox3.Text = "x"
+                f.Button4.PerformClick()
+                f.MenuItem12.PerformClick()
+                SelectRow(r, f.ListView1, 0)
+                Assert.Equal("C", Subjects(f.ListView1))
+                Assert.Equal("c x", f.TextBox1.Text)
+                f.MenuItem5.PerformClick()
+                Assert.Equal("C", Subjects(f.ListView1))
+                f.MenuItem9.PerformClick()
+                f.Button6.PerformClick()
+                Assert.Equal("A,C", Subjects(f.ListView1))
             End Sub)
     End Sub
 
