@@ -25,11 +25,6 @@ Namespace OpenNETCF.Windows.Forms
     Public Class MonthCalendar
         Inherits Global.System.Windows.Forms.MonthCalendar
 
-        ' Mono's MonthCalendar leaves its days blank at the default 8.25 point font; at 8 points it draws them.
-        Public Sub New()
-            Font = New Global.System.Drawing.Font(Font.FontFamily, 8)
-        End Sub
-
         Public Shadows Event DateSelected(ByVal sender As Object, ByVal e As DateRangeEventArgs)
         Public Shadows Event DateChanged(ByVal sender As Object, ByVal e As DateRangeEventArgs)
 
