@@ -403,6 +403,7 @@ Partial Class Form1
         'ListView3
         '
         Me.ListView3.CheckBoxes = True
+        Me.ListView3.MultiSelect = False
         Me.ListView3.Columns.Add(Me.ColumnHeader5)
         Me.ListView3.Columns.Add(Me.ColumnHeader6)
         Me.ListView3.Columns.Add(Me.ColumnHeader7)

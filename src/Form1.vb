@@ -279,7 +279,7 @@ Public Class Form1
         Power = False
         ListView3.Items.Clear()
         Refresh()
-        ListView3.Visible = False
+        ListView3.BeginUpdate()
         Dim dat, subj, Oid As String
         Dim val
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
@@ -310,7 +310,7 @@ Public Class Form1
         aufgaben.Dispose()
         outlookApp.Dispose()
         Power = True
-        ListView3.Visible = True
+        ListView3.EndUpdate()
         ListView3.Items.Item(0).Selected = True
         mouse(0)
     End Sub
