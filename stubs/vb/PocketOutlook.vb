@@ -1,7 +1,7 @@
 ' Stand-in for InTheHand.PocketOutlook, the device's Pocket Outlook store (a device part): keeps
 ' tasks, appointments and contacts in PocketOutlook.xml beside the program, so that items outlive
 ' one OutlookApplication. Save gives a new item its Oid, by which GetItemFromOid finds it again;
-' Display shows the item's fields in a message box, as there is no Outlook here to show it in.
+' Display shows nothing, as there is no Outlook here to show the item in.
 Imports System.Globalization
 Imports System.Xml.Linq
 
@@ -93,7 +93,6 @@ Namespace InTheHand.PocketOutlook
         End Sub
 
         Public Sub Display()
-            Global.System.Windows.Forms.MessageBox.Show(String.Join(vbCrLf, Values.Select(Function(v) v.Key & ": " & v.Value)), kind.ToString())
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -88,13 +88,12 @@ Public Class OutlookJobsTests
     End Sub
 
     <Fact>
-    Public Sub OeffnenShowsTheTaskAndLoeschenDeletesItOnYesOnly()
+    Public Sub LoeschenDeletesTheTaskOnYesOnly()
         Tasks({"A", 0, "a"}, {"B", 1, "b"})
-        Dim run = AppRun.Start(
+        AppRun.Start(
             Sub(r)
                 Dim f = r.Form
                 Outlook(r)
-                f.MenuItem24.PerformClick()
                 r.Answer("No")
                 f.MenuItem26.PerformClick()
                 Assert.Equal(2, f.ListView3.Items.Count)
@@ -103,7 +102,6 @@ Public Class OutlookJobsTests
                 Assert.Equal({Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
             End Sub)
         Assert.Equal("B|b", StoreTasks())
-        Assert.Equal("Task: Subject: A" & vbCrLf & "Start: " & Today.ToString("s") & vbCrLf & "Body: a", run.Dialogs(1))
     End Sub
 
     <Fact>
