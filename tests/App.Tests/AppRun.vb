@@ -70,6 +70,23 @@ Public Class AppRun
         Loop
     End Sub
 
+    ''' <summary>A tap on a row: it alone is selected.</summary>
+    Public Shared Sub SelectRow(ByVal r As AppRun, ByVal list As ListView, ByVal index As Integer)
+        list.SelectedItems.Clear()
+        list.Items(index).Selected = True
+        r.Wait(100)
+    End Sub
+
+    ''' <summary>What a control does on a click it handles itself (a day, a column header, a toolbar button).</summary>
+    Public Shared Sub Raise(ByVal c As Control, ByVal handler As String, ByVal e As EventArgs)
+        c.GetType().GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {e})
+    End Sub
+
+    ''' <summary>The short date of today plus offset days, as the lists show it.</summary>
+    Public Shared Function Day(ByVal offset As Integer) As String
+        Return FormatDateTime(Today.AddDays(offset), DateFormat.ShortDate)
+    End Function
+
     ''' <summary>The rows of a list as "date|subject|image index".</summary>
     Public Shared Function Rows(ByVal list As ListView) As String()
         Return list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "|" & i.SubItems(1).Text & "|" & i.ImageIndex).ToArray()

@@ -1,14 +1,9 @@
-Imports System.Reflection
 Imports InTheHand.AdoceNet
 Imports InTheHand.PocketOutlook
 
 Namespace Aufgaben
 ''' <summary>The jobs of Form1 and pOutlook that go through Pocket Outlook, the Today screen or the Help menu.</summary>
 Public Class OutlookJobsTests
-    Private Shared Function Day(ByVal offset As Integer) As String
-        Return FormatDateTime(Today.AddDays(offset), DateFormat.ShortDate)
-    End Function
-
     ''' <summary>A first start's folder whose Pocket Outlook store holds these tasks: subject, days from today (Nothing: no start date), body.</summary>
     Private Shared Sub Tasks(ByVal ParamArray tasks As Object()())
         AppRun.Clean()
@@ -45,23 +40,11 @@ Public Class OutlookJobsTests
         db.Open(apath() & "aufgaben.cdb")
         rs.Open("SELECT * FROM [Aufgaben]", db, 3)
         rs.AddNew()
-        rs.Fields.Item("datum").Value = Day(offset)
+        rs.Fields.Item("datum").Value = AppRun.Day(offset)
         rs.Fields.Item("subject").Value = subject
         rs.Fields.Item("archiv").Value = archived
         rs.Update()
         db.Close()
-    End Sub
-
-    ''' <summary>What a control does on a click it handles itself (a day, a toolbar button).</summary>
-    Private Shared Sub Raise(ByVal c As Control, ByVal handler As String, ByVal e As EventArgs)
-        c.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
-    End Sub
-
-    ''' <summary>A tap on a row: it alone is selected.</summary>
-    Private Shared Sub SelectRow(ByVal r As AppRun, ByVal list As ListView, ByVal index As Integer)
-        list.SelectedItems.Clear()
-        list.Items(index).Selected = True
-        r.Wait(100)
     End Sub
 
     ''' <summary>Opens the "Outlook" tab.</summary>
@@ -77,12 +60,12 @@ Public Class OutlookJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                Assert.Equal({"|Ohne|4", Day(0) & "|Heute|4", Day(1) & "|Morgen|4"}, AppRun.Rows(Outlook(r)))
+                Assert.Equal({"|Ohne|4", AppRun.Day(0) & "|Heute|4", AppRun.Day(1) & "|Morgen|4"}, AppRun.Rows(Outlook(r)))
                 Assert.Equal("b0", f.TextBox5.Text)
-                SelectRow(r, f.ListView3, 2)
+                AppRun.SelectRow(r, f.ListView3, 2)
                 Assert.Equal("b1", f.TextBox5.Text)
                 f.TextBox5.Text = "edited"
-                Raise(f.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(f.ToolBarButton1))
+                AppRun.Raise(f.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(f.ToolBarButton1))
             End Sub)
         Assert.Equal("Heute|bh,Morgen|edited,Ohne|b0,Später|b5", StoreTasks())
     End Sub
@@ -99,7 +82,7 @@ Public Class OutlookJobsTests
                 Assert.Equal(2, f.ListView3.Items.Count)
                 r.Answer("Yes")
                 f.MenuItem26.PerformClick()
-                Assert.Equal({Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
+                Assert.Equal({AppRun.Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
             End Sub)
         Assert.Equal("B|b", StoreTasks())
     End Sub
@@ -112,16 +95,16 @@ Public Class OutlookJobsTests
                 Dim f = r.Form
                 Outlook(r)
                 f.MenuItem25.PerformClick()
-                SelectRow(r, f.ListView3, 1)
+                AppRun.SelectRow(r, f.ListView3, 1)
                 f.MenuItem27.PerformClick()
-                SelectRow(r, f.ListView3, 0)
+                AppRun.SelectRow(r, f.ListView3, 0)
                 f.ListView3.Items(1).Checked = True
                 r.Wait(100)
-                Assert.Equal({Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
+                Assert.Equal({AppRun.Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
             End Sub)
         Assert.Equal("B|b", StoreTasks())
-        Assert.Equal(Day(0) & "|Sample|Note-Field...," & Day(1) & "|B|b", Records(False))
-        Assert.Equal(Day(2) & "|C|c," & Day(3) & "|D|d", Records(True))
+        Assert.Equal(AppRun.Day(0) & "|Sample|Note-Field...," & AppRun.Day(1) & "|B|b", Records(False))
+        Assert.Equal(AppRun.Day(2) & "|C|c," & AppRun.Day(3) & "|D|d", Records(True))
     End Sub
 
     <Fact>
@@ -135,9 +118,9 @@ Public Class OutlookJobsTests
                 f.TextBox4.Text = "Anruf"
                 f.Button7.PerformClick()
                 Assert.True(f.Panel1.Visible)
-                Raise(f.MonthCalendar1, "OnDateSelected", New DateRangeEventArgs(Today.AddDays(2), Today.AddDays(2)))
+                AppRun.Raise(f.MonthCalendar1, "OnDateSelected", New DateRangeEventArgs(Today.AddDays(2), Today.AddDays(2)))
                 Assert.False(f.Panel1.Visible)
-                Assert.Equal(Day(2) & "|Anruf|4", AppRun.Rows(f.ListView3)(2))
+                Assert.Equal(AppRun.Day(2) & "|Anruf|4", AppRun.Rows(f.ListView3)(2))
                 f.MenuItem1.PerformClick()
                 Assert.False(f.Panel4.Visible)
             End Sub)
@@ -145,7 +128,7 @@ Public Class OutlookJobsTests
         Assert.Equal({Today.AddDays(2), Today.AddDays(2)}, {task.StartDate, task.DueDate})
         Assert.Equal(3, New OutlookApplication().Tasks.Items.Count)
         Assert.StartsWith(app & ": Shareware", run.Dialogs.Last())
-        Assert.Equal(Day(0) & "|Sample|Note-Field...", Records(False))
+        Assert.Equal(AppRun.Day(0) & "|Sample|Note-Field...", Records(False))
     End Sub
 
     <Fact>
@@ -160,7 +143,7 @@ Public Class OutlookJobsTests
                 Assert.Equal(3, r.Form.ListView1.Items.Count)
             End Sub)
         Assert.Equal("Import...: Would you like import all 2 Tasks?", run.Dialogs(1))
-        Assert.Equal(Day(-1) & "|B|b," & Day(0) & "|Sample|Note-Field...," & Day(1) & "|A|a", Records(False))
+        Assert.Equal(AppRun.Day(-1) & "|B|b," & AppRun.Day(0) & "|Sample|Note-Field...," & AppRun.Day(1) & "|A|a", Records(False))
         Assert.Equal("A|a,B|b", StoreTasks())
     End Sub
 
@@ -171,7 +154,7 @@ Public Class OutlookJobsTests
         AddRecord("Zwei", 2, False)
         AppRun.Start(
             Sub(r)
-                SelectRow(r, r.Form.ListView1, 1)
+                AppRun.SelectRow(r, r.Form.ListView1, 1)
                 r.Form.MenuItem22.PerformClick()
                 r.Form.MenuItem23.PerformClick()
             End Sub)
@@ -219,7 +202,7 @@ Public Class OutlookJobsTests
         Assert.False(IO.File.Exists(screen))
         IO.File.WriteAllLines(apath() & "Task Icon.ini", {"False", "True", ""})
         AppRun.Start(Sub(r) r.Form.MenuItem11.PerformClick())
-        Assert.Equal({"Daily Tasks: (Access)", "114", Day(0) & " Sample", Day(1) & " Morgen"}, IO.File.ReadAllLines(screen))
+        Assert.Equal({"Daily Tasks: (Access)", "114", AppRun.Day(0) & " Sample", AppRun.Day(1) & " Morgen"}, IO.File.ReadAllLines(screen))
     End Sub
 
     <Fact>

@@ -1,14 +1,9 @@
 Imports System.Globalization
-Imports System.Reflection
 Imports InTheHand.AdoceNet
 
 Namespace Aufgaben
 ''' <summary>The jobs Form1 offers on the records of aufgaben.cdb, each run through Form1's own handlers.</summary>
 Public Class RecordJobsTests
-    Private Shared Function Day(ByVal offset As Integer) As String
-        Return FormatDateTime(Today.AddDays(offset), DateFormat.ShortDate)
-    End Function
-
     ''' <summary>A started program folder whose database holds only these records.</summary>
     Private Shared Sub Records(ByVal ParamArray recs As Object()())
         AppRun.Clean()
@@ -29,7 +24,7 @@ Public Class RecordJobsTests
         For Each r In recs
             add.AddNew()
             add.Fields.Item("subject").Value = r(0)
-            add.Fields.Item("datum").Value = Day(r(1))
+            add.Fields.Item("datum").Value = AppRun.Day(r(1))
             add.Fields.Item("archiv").Value = r(2)
             If r.Length > 3 Then add.Fields.Item("body").Value = r(3)
             add.Update()
@@ -52,19 +47,9 @@ Public Class RecordJobsTests
         Return result
     End Function
 
-    ''' <summary>What a control does on a click it handles itself (a day, a column header, a toolbar button).</summary>
-    Private Shared Sub Raise(ByVal c As Control, ByVal handler As String, ByVal e As EventArgs)
-        c.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
-    End Sub
-
     Private Shared Sub Pick(ByVal f As Form1, ByVal offset As Integer)
         f.MonthCalendar1.SetDate(Today.AddDays(offset))
-        Raise(f.MonthCalendar1, "OnDateSelected", New DateRangeEventArgs(Today.AddDays(offset), Today.AddDays(offset)))
-    End Sub
-
-    Private Shared Sub SelectRow(ByVal r As AppRun, ByVal list As ListView, ByVal index As Integer)
-        list.Items(index).Selected = True
-        r.Wait(100)
+        AppRun.Raise(f.MonthCalendar1, "OnDateSelected", New DateRangeEventArgs(Today.AddDays(offset), Today.AddDays(offset)))
     End Sub
 
     <Fact>
@@ -77,10 +62,10 @@ Public Class RecordJobsTests
                 Assert.True(f.Panel4.Visible)
                 f.TextBox4.Text = "Milk"
                 f.Button7.PerformClick()
-                Assert.Equal(Day(0) & "|Milk|1", AppRun.Rows(f.ListView1).Last())
+                Assert.Equal(AppRun.Day(0) & "|Milk|1", AppRun.Rows(f.ListView1).Last())
                 Assert.True(f.Panel1.Visible)
                 Pick(f, 2)
-                Assert.Equal(Day(2) & "|Milk|2", AppRun.Rows(f.ListView1).Last())
+                Assert.Equal(AppRun.Day(2) & "|Milk|2", AppRun.Rows(f.ListView1).Last())
                 Assert.False(f.Panel1.Visible)
                 f.MenuItem1.PerformClick()
                 f.TextBox4.Text = "Bread"
@@ -100,9 +85,9 @@ Public Class RecordJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                Assert.Equal({Day(-1) & "|Old|0", Day(0) & "|Now|1", Day(1) & "|Later|2"}, AppRun.Rows(f.ListView1))
+                Assert.Equal({AppRun.Day(-1) & "|Old|0", AppRun.Day(0) & "|Now|1", AppRun.Day(1) & "|Later|2"}, AppRun.Rows(f.ListView1))
                 f.TabControl1.SelectedIndex = 1
-                Assert.Equal({Day(-3) & "|Done|0"}, AppRun.Rows(f.ListView2))
+                Assert.Equal({AppRun.Day(-3) & "|Done|0"}, AppRun.Rows(f.ListView2))
                 Assert.True(f.ListView2.Items(0).Checked)
                 Store({"New", 5, True})
                 f.MenuItem5.PerformClick()
@@ -116,11 +101,11 @@ Public Class RecordJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                SelectRow(r, f.ListView1, 1)
+                AppRun.SelectRow(r, f.ListView1, 1)
                 f.MenuItem3.PerformClick()
                 Assert.True(f.Panel1.Visible)
                 Pick(f, -2)
-                Assert.Equal(Day(-2) & "|B|0", AppRun.Rows(f.ListView1)(1))
+                Assert.Equal(AppRun.Day(-2) & "|B|0", AppRun.Rows(f.ListView1)(1))
             End Sub)
         Assert.Equal("B,A", Listed(0))
     End Sub
@@ -131,7 +116,7 @@ Public Class RecordJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                SelectRow(r, f.ListView1, 1)
+                AppRun.SelectRow(r, f.ListView1, 1)
                 r.Answer("OK", "")
                 f.MenuItem6.PerformClick()
                 Assert.Equal("A,B", Subjects(f.ListView1))
@@ -148,7 +133,7 @@ Public Class RecordJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                SelectRow(r, f.ListView1, 0)
+                AppRun.SelectRow(r, f.ListView1, 0)
                 r.Answer("No")
                 f.MenuItem7.PerformClick()
                 Assert.Equal("A,B", Subjects(f.ListView1))
@@ -165,12 +150,12 @@ Public Class RecordJobsTests
         AppRun.Start(
             Sub(r)
                 Dim f = r.Form
-                SelectRow(r, f.ListView1, 1)
+                AppRun.SelectRow(r, f.ListView1, 1)
                 f.MenuItem12.PerformClick()
                 Assert.Equal("A", Subjects(f.ListView1))
                 f.TabControl1.SelectedIndex = 1
                 Assert.Equal("B", Subjects(f.ListView2))
-                SelectRow(r, f.ListView2, 0)
+                AppRun.SelectRow(r, f.ListView2, 0)
                 f.MenuItem12.PerformClick()
                 Assert.Equal("", Subjects(f.ListView2))
                 f.TabControl1.SelectedIndex = 0
@@ -203,14 +188,14 @@ Public Class RecordJobsTests
             Sub(r)
                 Dim f = r.Form
                 Assert.Equal("note a", f.TextBox1.Text)
-                SelectRow(r, f.ListView1, 1)
+                AppRun.SelectRow(r, f.ListView1, 1)
                 Assert.Equal("note b", f.TextBox1.Text)
                 f.TextBox1.Text = "by button"
                 Assert.True(f.ToolBarButton1.Enabled)
-                Raise(f.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(f.ToolBarButton1))
+                AppRun.Raise(f.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(f.ToolBarButton1))
                 f.MenuItem13.PerformClick()
                 Assert.False(f.ToolBarButton1.Visible)
-                SelectRow(r, f.ListView1, 0)
+                AppRun.SelectRow(r, f.ListView1, 0)
                 f.TextBox1.Text = "at once"
             End Sub)
         Assert.Equal("True", IO.File.ReadAllText(apath() & "aufgaben.ini").Trim())
@@ -218,7 +203,7 @@ Public Class RecordJobsTests
             Sub(r)
                 Assert.True(r.Form.MenuItem13.Checked)
                 Assert.Equal("at once", r.Form.TextBox1.Text)
-                SelectRow(r, r.Form.ListView1, 1)
+                AppRun.SelectRow(r, r.Form.ListView1, 1)
                 Assert.Equal("by button", r.Form.TextBox1.Text)
             End Sub)
     End Sub
@@ -276,7 +261,7 @@ Public Class RecordJobsTests
                 f.TextBox3.Text = "x"
                 f.Button4.PerformClick()
                 f.MenuItem12.PerformClick()
-                SelectRow(r, f.ListView1, 0)
+                AppRun.SelectRow(r, f.ListView1, 0)
                 Assert.Equal("C", Subjects(f.ListView1))
                 Assert.Equal("c x", f.TextBox1.Text)
                 f.MenuItem5.PerformClick()
@@ -296,7 +281,7 @@ Public Class RecordJobsTests
             Sub(r)
                 Dim f = r.Form
                 Dim click = Function(column As Integer)
-                                Raise(f.ListView1, "OnColumnClick", New ColumnClickEventArgs(column))
+                                AppRun.Raise(f.ListView1, "OnColumnClick", New ColumnClickEventArgs(column))
                                 Return Subjects(f.ListView1)
                             End Function
                 Assert.Equal("B,C,A", Subjects(f.ListView1))
