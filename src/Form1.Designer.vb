@@ -568,7 +568,7 @@ Partial Class Form1
         'Label3
         '
         Me.Label3.Location = New System.Drawing.Point(8, 48)
-        Me.Label3.Size = New System.Drawing.Size(180, 12)
+        Me.Label3.Size = New System.Drawing.Size(180, 16)
         Me.Label3.Text = "Bei mehreren Wörtern:"
         '
         'CheckBox1

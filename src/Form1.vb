@@ -538,7 +538,7 @@ Public Class Form1
         If TabControl1.SelectedIndex = 0 Then a = ListView1.SelectedIndices(0) + 1
         If TabControl1.SelectedIndex = 1 Then a = ListView2.SelectedIndices(0) + 1
         Dim b
-        If Sprache = 0 Then b = MsgBox("Wollen Sie diesen Datensatz wirlich löschen?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Löschen...")
+        If Sprache = 0 Then b = MsgBox("Wollen Sie diesen Datensatz wirklich löschen?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Löschen...")
         If Sprache = 1 Then b = MsgBox("Would you like delete this record?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete...")
         If b = vbNo Then Exit Sub
         rs.AbsolutePosition = a
@@ -666,7 +666,7 @@ Public Class Form1
     Private Sub MenuItem13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem13.Click
         MenuItem13.Checked = Not MenuItem13.Checked
         speichern()
-        ToolBarButton1.Visible = Not MenuItem13.Checked
+        ToolBarButton1.Visible = Not MenuItem13.Checked Or TabControl1.SelectedIndex = 2
     End Sub
     ''' <summary>
     ''' aufgaben.ini holds one line: the Checked state of the immediate-save option as Boolean text.
@@ -884,7 +884,7 @@ Public Class Form1
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         Dim a
         If Sprache = 0 Then a = MsgBox("Wollen Sie diesen Eintrag löschen?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Löschen...")
-        If Sprache = 1 Then a = MsgBox("Would you like delete this entry?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Löschen...")
+        If Sprache = 1 Then a = MsgBox("Would you like delete this entry?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete...")
         If a = MsgBoxResult.No Then Exit Sub
         itm.Delete()
         ListView3.Items.RemoveAt(Xd)
@@ -932,7 +932,6 @@ Public Class Form1
         If VersionOS() <= 2003 Then Exit Sub
         Dim Xd, Oid
         Xd = e.Index
-        MsgBox("#" & Xd)
         Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)

@@ -75,7 +75,7 @@ Module Module1
         Shellx("mailto:?subject=" & Uri.EscapeDataString(app & " " & ver), "")
     End Sub
 
-    ''' <summary>Opens the program's web page; the first commit names no address, so Homepage is empty.</summary>
+    ''' <summary>Opens Homepage, the program's web page; while it is empty, Shellx starts nothing.</summary>
     Sub wwwTorvirel()
         Shellx(Homepage, "")
     End Sub

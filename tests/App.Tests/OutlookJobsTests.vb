@@ -64,6 +64,8 @@ Public Class OutlookJobsTests
                 Assert.Equal("b0", f.TextBox5.Text)
                 AppRun.SelectRow(r, f.ListView3, 2)
                 Assert.Equal("b1", f.TextBox5.Text)
+                f.MenuItem13.PerformClick()
+                Assert.True(f.ToolBarButton1.Visible)
                 f.TextBox5.Text = "edited"
                 AppRun.Raise(f.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(f.ToolBarButton1))
             End Sub)
@@ -73,7 +75,7 @@ Public Class OutlookJobsTests
     <Fact>
     Public Sub LoeschenDeletesTheTaskOnYesOnly()
         Tasks({"A", 0, "a"}, {"B", 1, "b"})
-        AppRun.Start(
+        Dim run = AppRun.Start(
             Sub(r)
                 Dim f = r.Form
                 Outlook(r)
@@ -84,6 +86,7 @@ Public Class OutlookJobsTests
                 f.MenuItem26.PerformClick()
                 Assert.Equal({AppRun.Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
             End Sub)
+        Assert.Equal("Delete...: Would you like delete this entry?", run.Dialogs(1))
         Assert.Equal("B|b", StoreTasks())
     End Sub
 
@@ -102,6 +105,7 @@ Public Class OutlookJobsTests
                 r.Wait(100)
                 Assert.Equal({AppRun.Day(1) & "|B|4"}, AppRun.Rows(f.ListView3))
             End Sub)
+        Assert.StartsWith(app & ": Shareware", run.Dialogs.Single())
         Assert.Equal("B|b", StoreTasks())
         Assert.Equal(AppRun.Day(0) & "|Sample|Note-Field...," & AppRun.Day(1) & "|B|b", Records(False))
         Assert.Equal(AppRun.Day(2) & "|C|c," & AppRun.Day(3) & "|D|d", Records(True))
