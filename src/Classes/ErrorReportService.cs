@@ -39,14 +39,16 @@ public sealed class ErrorReportService
         string? userComment,
         string installationId)
     {
-        var endpoint = ReportEndpointUrl;
-
-        // Allows reporting to be turned off by emptying the URL constant.
-        if (string.IsNullOrWhiteSpace(endpoint))
-            return (false, "Kein Berichts-Endpunkt konfiguriert.");
-
         try
         {
+            // "ErrorReportingUrl" in aufgaben.config.json beside the program where that file names
+            // it, else the URL constant; read inside try, so a broken file also ends in a message.
+            var endpoint = UpdateService.ReadConfig("ErrorReportingUrl", ReportEndpointUrl, ReportEndpointUrl);
+
+            // Allows reporting to be turned off by an empty URL (in the file or the constant).
+            if (string.IsNullOrWhiteSpace(endpoint))
+                return (false, "Kein Berichts-Endpunkt konfiguriert.");
+
             var payload = BuildPayload(exception, userComment, installationId);
             var json = JsonSerializer.Serialize(payload, _jsonOptions);
 

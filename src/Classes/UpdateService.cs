@@ -186,7 +186,7 @@ namespace Aufgaben.Classes
             string? url;
             try
             {
-                url = ReadUpdateUrl();
+                url = ReadConfig("UpdateUrl", AppConfig.HasUpdateUrl ? AppConfig.ActiveUpdateUrl : null, null);
             }
             catch (Exception ex)
             {
@@ -231,22 +231,23 @@ namespace Aufgaben.Classes
         }
 
         /// <summary>
-        /// "UpdateUrl" of aufgaben.config.json beside the program where the file exists (empty or
-        /// missing there: not configured), else the built-in address.
+        /// The value of <paramref name="key"/> in aufgaben.config.json beside the program where the
+        /// file names it; <paramref name="withoutFile"/> where there is no such file, else
+        /// <paramref name="withoutKey"/>. "UpdateUrl" empty or missing there: not configured.
         /// </summary>
-        private static string? ReadUpdateUrl()
+        internal static string? ReadConfig(string key, string? withoutFile, string? withoutKey)
         {
             var path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigFileName);
             if (!File.Exists(path))
-                return AppConfig.HasUpdateUrl ? AppConfig.ActiveUpdateUrl : null;
+                return withoutFile;
             using var document = JsonDocument.Parse(File.ReadAllText(path));
             foreach (var property in document.RootElement.EnumerateObject())
             {
-                if (string.Equals(property.Name, "UpdateUrl", StringComparison.OrdinalIgnoreCase) &&
+                if (string.Equals(property.Name, key, StringComparison.OrdinalIgnoreCase) &&
                     property.Value.ValueKind == JsonValueKind.String)
                     return property.Value.GetString();
             }
-            return null;
+            return withoutKey;
         }
 
         private UpdateCheckResult Fail(string message)
