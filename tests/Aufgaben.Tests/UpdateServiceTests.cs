@@ -11,6 +11,7 @@ namespace Aufgaben.Tests;
 /// The update check and download against a manifest and an installer served on 127.0.0.1 by
 /// the test, with the address set in aufgaben.config.json beside the program.
 /// </summary>
+[Collection(UpdateService.ConfigFileName)]
 public sealed class UpdateServiceTests : IDisposable
 {
     private static readonly string ConfigPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, UpdateService.ConfigFileName);
