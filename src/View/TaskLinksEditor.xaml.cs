@@ -34,13 +34,15 @@ namespace Aufgaben.View
 
         public TaskLinksEditor()
         {
-            InitializeComponent();
-
+            // Set before InitializeComponent: the XAML binds them by element name and they raise
+            // no change notification.
             OpenLinkCommand = new RelayCommand<Link?>(OpenLink);
             EditLinkCommand = new RelayCommand(EditLink);
             DeleteLinkCommand = new RelayCommand(DeleteLink);
             MoveLinkUpCommand = new RelayCommand(MoveLinkUp, CanMoveLinkUp);
             MoveLinkDownCommand = new RelayCommand(MoveLinkDown, CanMoveLinkDown);
+
+            InitializeComponent();
         }
 
         public TaskItem? TaskItem

@@ -27,12 +27,14 @@ namespace Aufgaben.View
 
         public TaskStepsEditor()
         {
-            InitializeComponent();
-
+            // Set before InitializeComponent: the XAML binds them by element name and they raise
+            // no change notification.
             EditStepCommand = new RelayCommand(EditStep);
             DeleteStepCommand = new RelayCommand(DeleteStep);
             MoveStepUpCommand = new RelayCommand(MoveStepUp, CanMoveStepUp);
             MoveStepDownCommand = new RelayCommand(MoveStepDown, CanMoveStepDown);
+
+            InitializeComponent();
         }
 
         public TaskItem? TaskItem
