@@ -3,7 +3,7 @@ using Xunit;
 
 namespace Aufgaben.Tests;
 
-/// <summary>Rules of TaskItem that postponing, finishing, duplicating and tagging rest on.</summary>
+/// <summary>Rules of TaskItem that postponing, finishing, ticking steps, duplicating and tagging rest on.</summary>
 public class TaskRulesTests
 {
     [Fact]
@@ -43,6 +43,23 @@ public class TaskRulesTests
         task.CompleteTask();
         Assert.Equal(AufgabenStatus.Abgebrochen, task.Status);
         Assert.False(task.IsOpen);
+    }
+
+    [Fact]
+    public void Ticking_steps_starts_the_task_and_the_last_one_finishes_it()
+    {
+        var task = TasksFactory.CreateTaskItem("t");
+        task.AddStep(new TaskStep { Title = "a" });
+        task.AddStep(new TaskStep { Title = "b" });
+
+        task.Steps[0].Completed = true;
+        Assert.Equal(AufgabenStatus.Aktiv, task.Status);
+        Assert.Equal("1/2", task.StepsProgress);
+        Assert.True(task.HasOpenSteps);
+
+        task.Steps[1].Completed = true;
+        Assert.True(task.IsDone);
+        Assert.False(task.HasOpenSteps);
     }
 
     [Fact]
