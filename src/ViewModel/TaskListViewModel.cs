@@ -469,19 +469,21 @@ namespace Aufgaben.ViewModel
         /// </summary>
         private void DuplicateSelectedTask()
         {
-            if (SelectedTaskItem == null) return;
+            // Tasks.Add selects the duplicate, so the original is kept in a local.
+            var original = SelectedTaskItem;
+            if (original == null) return;
 
-            var duplicate = SelectedTaskItem.Clone();
+            var duplicate = original.Clone();
             duplicate.RecurrencePattern.Type = RecurrenceType.None;
-            duplicate.Title = SelectedTaskItem.Title + " (Kopie)";
+            duplicate.Title = original.Title + " (Kopie)";
 
             _repo.Add(duplicate);
             Tasks.Add(duplicate);
             duplicate.PropertyChanged += OnTaskItemPropertyChanged;
 
-            if (SelectedTaskItem.FollowUpTaskId.HasValue)
+            if (original.FollowUpTaskId.HasValue)
             {
-                var originalFollowUp = Tasks.FirstOrDefault(t => t.TaskId == SelectedTaskItem.FollowUpTaskId);
+                var originalFollowUp = Tasks.FirstOrDefault(t => t.TaskId == original.FollowUpTaskId);
                 if (originalFollowUp != null)
                 {
                     var clonedChain = CloneFollowUpChain(originalFollowUp);
