@@ -1399,14 +1399,11 @@ namespace Aufgaben.ViewModel
                     .Select(g => (tag: g.Key, count: g.Count()))
                     .OrderBy(x => x.tag);
 
-        /// <summary>
-        /// RemoveTag gets the spelling the caller passed, not the one stored on the task.
-        /// </summary>
         private void RenameTagInAllTasks(string oldTag, string newTag)
         {
             foreach (var task in Tasks.Where(t => t.TagsStorage.Contains(oldTag, StringComparer.OrdinalIgnoreCase)).ToList())
             {
-                task.RemoveTag(oldTag);
+                task.RemoveTag(task.TagsStorage.First(t => t.Equals(oldTag, StringComparison.OrdinalIgnoreCase)));
                 task.AddTag(newTag);
                 _repo.Update(task);
             }
@@ -1420,7 +1417,7 @@ namespace Aufgaben.ViewModel
         {
             foreach (var task in Tasks.Where(t => t.TagsStorage.Contains(tag, StringComparer.OrdinalIgnoreCase)).ToList())
             {
-                task.RemoveTag(tag);
+                task.RemoveTag(task.TagsStorage.First(t => t.Equals(tag, StringComparison.OrdinalIgnoreCase)));
                 _repo.Update(task);
             }
             _tagColorService.RemoveTag(tag);
