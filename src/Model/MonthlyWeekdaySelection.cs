@@ -1,3 +1,5 @@
+using System.ComponentModel;
+
 namespace Aufgaben.Model;
 
 /// <summary>
@@ -6,13 +8,30 @@ namespace Aufgaben.Model;
 /// </summary>
 public enum MonthlyWeekdaySelection
 {
+    [Description("Sonntag")]
     Sunday = DayOfWeek.Sunday,
+
+    [Description("Montag")]
     Monday = DayOfWeek.Monday,
+
+    [Description("Dienstag")]
     Tuesday = DayOfWeek.Tuesday,
+
+    [Description("Mittwoch")]
     Wednesday = DayOfWeek.Wednesday,
+
+    [Description("Donnerstag")]
     Thursday = DayOfWeek.Thursday,
+
+    [Description("Freitag")]
     Friday = DayOfWeek.Friday,
+
+    [Description("Samstag")]
     Saturday = DayOfWeek.Saturday,
+
+    [Description("Arbeitstag")]
     Workday,
+
+    [Description("Wochenend-Tag")]
     WeekendDay
 }
