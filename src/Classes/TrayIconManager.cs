@@ -1,3 +1,4 @@
+using Aufgaben.Helpers;
 using System;
 using System.Windows;
 using Forms = System.Windows.Forms;
@@ -18,7 +19,7 @@ namespace Aufgaben.Classes
         {
             _window = window;
             var menu = new Forms.ContextMenuStrip();
-            menu.Items.Add("Öffnen", null, (_, _) => ShowWindow());
+            menu.Items.Add("Öffnen", null, (_, _) => WindowActivator.BringToFront(_window));
             menu.Items.Add("Beenden", null, (_, _) => requestExit());
             _notifyIcon = new Forms.NotifyIcon
             {
@@ -29,16 +30,9 @@ namespace Aufgaben.Classes
             };
             _notifyIcon.MouseClick += (_, e) =>
             {
-                if (e.Button == Forms.MouseButtons.Left) ShowWindow();
+                if (e.Button == Forms.MouseButtons.Left) WindowActivator.BringToFront(_window);
             };
             window.Closed += (_, _) => Dispose();
-        }
-
-        private void ShowWindow()
-        {
-            if (!_window.IsVisible) _window.Show();
-            if (_window.WindowState == WindowState.Minimized) _window.WindowState = WindowState.Normal;
-            _window.Activate();
         }
 
         private static System.Drawing.Icon LoadIcon()
