@@ -469,19 +469,21 @@ namespace Aufgaben.ViewModel
         /// </summary>
         private void DuplicateSelectedTask()
         {
-            if (SelectedTaskItem == null) return;
+            // Tasks.Add selects the duplicate, so the original is kept in a local.
+            var original = SelectedTaskItem;
+            if (original == null) return;
 
-            var duplicate = SelectedTaskItem.Clone();
+            var duplicate = original.Clone();
             duplicate.RecurrencePattern.Type = RecurrenceType.None;
-            duplicate.Title = SelectedTaskItem.Title + " (Kopie)";
+            duplicate.Title = original.Title + " (Kopie)";
 
             _repo.Add(duplicate);
             Tasks.Add(duplicate);
             duplicate.PropertyChanged += OnTaskItemPropertyChanged;
 
-            if (SelectedTaskItem.FollowUpTaskId.HasValue)
+            if (original.FollowUpTaskId.HasValue)
             {
-                var originalFollowUp = Tasks.FirstOrDefault(t => t.TaskId == SelectedTaskItem.FollowUpTaskId);
+                var originalFollowUp = Tasks.FirstOrDefault(t => t.TaskId == original.FollowUpTaskId);
                 if (originalFollowUp != null)
                 {
                     var clonedChain = CloneFollowUpChain(originalFollowUp);
@@ -1397,14 +1399,11 @@ namespace Aufgaben.ViewModel
                     .Select(g => (tag: g.Key, count: g.Count()))
                     .OrderBy(x => x.tag);
 
-        /// <summary>
-        /// RemoveTag gets the spelling the caller passed, not the one stored on the task.
-        /// </summary>
         private void RenameTagInAllTasks(string oldTag, string newTag)
         {
             foreach (var task in Tasks.Where(t => t.TagsStorage.Contains(oldTag, StringComparer.OrdinalIgnoreCase)).ToList())
             {
-                task.RemoveTag(oldTag);
+                task.RemoveTag(task.TagsStorage.First(t => t.Equals(oldTag, StringComparison.OrdinalIgnoreCase)));
                 task.AddTag(newTag);
                 _repo.Update(task);
             }
@@ -1418,7 +1417,7 @@ namespace Aufgaben.ViewModel
         {
             foreach (var task in Tasks.Where(t => t.TagsStorage.Contains(tag, StringComparer.OrdinalIgnoreCase)).ToList())
             {
-                task.RemoveTag(tag);
+                task.RemoveTag(task.TagsStorage.First(t => t.Equals(tag, StringComparison.OrdinalIgnoreCase)));
                 _repo.Update(task);
             }
             _tagColorService.RemoveTag(tag);
