@@ -92,11 +92,11 @@ public sealed class LiteDbTaskRepository : ITaskRepository, ITaskTemplateReposit
     public IEnumerable<TaskItem> GetAll()
     {
         // Only the first call reads the database; later calls return the cache, including tasks
-        // added since.
+        // added since. Tasks added before the first call are already cached and not read twice.
         if (!isInitialized)
         {
-
-            Tasks.AddRange(_col.FindAll());
+            var cachedIds = Tasks.Select(t => t.TaskId).ToHashSet();
+            Tasks.AddRange(_col.FindAll().Where(t => !cachedIds.Contains(t.TaskId)));
             isInitialized = true;
         }
         return Tasks;

@@ -36,7 +36,7 @@ namespace Aufgaben.ViewModel
         }
 
         /// <summary>
-        /// The exception is dereferenced here, so a null argument throws despite the nullable type.
+        /// A null exception leaves title and details empty; CanSend and HasException stay false.
         /// </summary>
         public UnhandledExceptionViewModel(Exception? exception, string installationId)
         {
@@ -44,10 +44,10 @@ namespace Aufgaben.ViewModel
             _installationId = installationId;
 
             // Setzt einen „kurzen“ Titel – z.B. die Exception-Message
-            _errorTitle = exception.Message;
+            _errorTitle = exception?.Message ?? "";
 
             // Kompletter Stacktrace
-            _errorDetails = exception.ToString();
+            _errorDetails = exception?.ToString() ?? "";
         }
 
         public string ErrorDetails

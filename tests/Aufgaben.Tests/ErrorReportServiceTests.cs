@@ -2,6 +2,7 @@ using System.Net;
 using System.Net.Sockets;
 using System.Text.Json;
 using Aufgaben.Classes;
+using Aufgaben.ViewModel;
 using ErrorReportServer;
 using Xunit;
 
@@ -51,5 +52,15 @@ public sealed class ErrorReportServiceTests : IDisposable
 
         Assert.Equal((false, "Fehler beim Senden (HTTP 401). Bitte später erneut versuchen."), result);
         Assert.Empty(Directory.GetFiles(_reports.Path));
+    }
+
+    [Fact]
+    public async Task Crash_dialog_without_an_exception_opens_and_sends_nothing()
+    {
+        var viewModel = new UnhandledExceptionViewModel(null, "test");
+
+        Assert.False(viewModel.CanSend);
+        await viewModel.SendReportAsync();
+        Assert.False(viewModel.HasSendResult);
     }
 }

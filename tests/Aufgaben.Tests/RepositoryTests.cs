@@ -80,6 +80,17 @@ public class RepositoryTests
     }
 
     [Fact]
+    public void Task_added_before_the_first_GetAll_is_listed_once()
+    {
+        using var dir = new TempDir();
+        using var repo = new LiteDbTaskRepository(dir.File("Tasks.db"));
+        var task = TasksFactory.CreateTaskItem("Einkauf");
+        repo.Add(task);
+
+        Assert.Same(task, Assert.Single(repo.GetAll()));
+    }
+
+    [Fact]
     public void Settings_are_saved_and_loaded()
     {
         using var dir = new TempDir();
