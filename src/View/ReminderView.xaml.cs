@@ -39,6 +39,8 @@ namespace Aufgaben.View
             InitializeComponent();
             DataContext = new ReminderViewModel(settings, dueReminders, allTasks, setDoneWithFollowUps, addFollowUp, removeFollowUp);
             Settings = settings;
+            // The bounce timer would keep the closed window alive and moving.
+            Closed += (_, _) => _moveWindowTimer.Stop();
         }
 
         public Model.Settings Settings { get; set; }

@@ -40,18 +40,20 @@ public partial class TagManagerView : Window
     private void RefreshTagList()
     {
         var tags = _getTagsWithCount().ToList();
+        // Replacing ItemsSource clears the selection and with it _selectedTag, so it is kept here.
+        var selectedTag = _selectedTag;
         ListViewTags.ItemsSource = tags
             .Select(t => new TagEntry(t.Tag, t.Count, TagBrushes.FromHex(_getTagColor(t.Tag))))
             .ToList();
 
         // Keep the current selection, if the tag still exists.
-        if (_selectedTag != null)
+        if (selectedTag != null)
         {
             // The selection is looked up in the freshly built list because the old TagEntry
             // instances are gone after ItemsSource is replaced; matching ignores case, so a rename
             // that only changes casing still finds the row.
             var stillExists = ((IEnumerable<TagEntry>)ListViewTags.ItemsSource)
-                .FirstOrDefault(x => x.Tag.Equals(_selectedTag, StringComparison.OrdinalIgnoreCase));
+                .FirstOrDefault(x => x.Tag.Equals(selectedTag, StringComparison.OrdinalIgnoreCase));
             if (stillExists != null)
                 ListViewTags.SelectedItem = stillExists;
             else

@@ -66,8 +66,8 @@ namespace Aufgaben.ViewModel
             // wins.
             TagColorService.Current = _tagColorService;
 
-            // Debounced save: only the last task that changed is written, so an edit to a second
-            // task within 500 ms replaces the pending first one.
+            // Debounced save: the last task that changed is written; an edit to a second task
+            // within 500 ms writes the pending first one at once.
             _saveDebounceTimer.Tick += (_, _) =>
             {
                 _saveDebounceTimer.Stop();
@@ -321,6 +321,8 @@ namespace Aufgaben.ViewModel
                 _deletedTasksBuffer.Clear();
                 foreach (var taskItem in selectedTasks)
                 {
+                    // A selected follow-up may already be buffered with its parent's chain.
+                    if (_deletedTasksBuffer.Contains(taskItem)) continue;
                     CollectAndDeleteFollowUpChainForUndo(taskItem);
                     _deletedTasksBuffer.Add(taskItem);
                     DeleteTask(taskItem);
@@ -969,9 +971,8 @@ namespace Aufgaben.ViewModel
         }
 
         /// <summary>
-        /// Central save and reaction hub for every task. Immediate properties cancel any pending
-        /// debounced save, so an edit typed into another task within the last 500 ms is not
-        /// written.
+        /// Central save and reaction hub for every task. Immediate properties write any pending
+        /// debounced save at once together with their own task.
         /// </summary>
         private void OnTaskItemPropertyChanged(object? sender, PropertyChangedEventArgs e)
         {
@@ -985,11 +986,15 @@ namespace Aufgaben.ViewModel
             if (_immediateWriteProperties.Contains(e.PropertyName ?? string.Empty))
             {
                 _saveDebounceTimer.Stop();
+                if (_pendingSaveItem != null && !ReferenceEquals(_pendingSaveItem, taskItem))
+                    _repo.Update(_pendingSaveItem);
                 _pendingSaveItem = null;
                 _repo.Update(taskItem);
             }
             else
             {
+                if (_pendingSaveItem != null && !ReferenceEquals(_pendingSaveItem, taskItem))
+                    _repo.Update(_pendingSaveItem);
                 _pendingSaveItem = taskItem;
                 _saveDebounceTimer.Stop();
                 _saveDebounceTimer.Start();
@@ -1158,8 +1163,7 @@ namespace Aufgaben.ViewModel
                 followUpTask.DueDate = dueDate;
                 // The follow-up gets a reminder at its due time only if the completed task had a
                 // reminder.
-                if (completedTask.ReminderDate.HasValue)
-                    followUpTask.ReminderDate = dueDate;
+                followUpTask.ReminderDate = completedTask.ReminderDate.HasValue ? dueDate : null;
             }
 
             _repo.Update(followUpTask);
@@ -1256,8 +1260,8 @@ namespace Aufgaben.ViewModel
 
         /// <summary>
         /// Sets the reminder to the due date plus the configured time of day. If the due date is
-        /// today and already past, the reminder is set one hour from now; for example, at 15:20 a
-        /// due time of 09:00 gives 16:20.
+        /// today and that reminder is already past, it is set one hour from now; for example, at
+        /// 15:20 a reminder time of 09:00 gives 16:20.
         /// </summary>
         private void SetDefaultReminderTime(TaskItem taskItem)
         {
@@ -1269,7 +1273,7 @@ namespace Aufgaben.ViewModel
                     taskItem.ReminderDate = ((DateTime)taskItem.DueDate).Add(Settings.DefaultReminderTime);
                     if (((DateTime)taskItem.DueDate).Date == DateTime.Today)
                     {
-                        if (((DateTime)taskItem.DueDate) < DateTime.Now)
+                        if (taskItem.ReminderDate < DateTime.Now)
                             taskItem.ReminderDate = DateTime.Now.AddHours(1);
                     }
                 }
