@@ -212,7 +212,7 @@ public partial class MainWindow : Window
         var now = DateTime.Now.ToString("yyyyMMdd_HHmmss");
         var backupFileName = Path.Combine(backupDirectory,
             Path.GetFileNameWithoutExtension(dbPath) + "_" + now + ".db");
-        File.Copy(dbPath, backupFileName, false);
+        File.Copy(dbPath, backupFileName, true);
         var backupFiles = Directory.GetFiles(backupDirectory, Path.GetFileNameWithoutExtension(dbPath) + "_*.db")
             .OrderBy(f => f).ToList();
         while (backupFiles.Count > backupCount)

@@ -58,7 +58,7 @@ namespace Aufgaben.Classes
                         file,
                         TryParseTimestamp(nameWithoutExt, baseName),
                         new FileInfo(file).Length,
-                        nameWithoutExt.EndsWith(PreRestoreSuffix, StringComparison.OrdinalIgnoreCase));
+                        nameWithoutExt.Contains(PreRestoreSuffix, StringComparison.OrdinalIgnoreCase));
                 })
                 .OrderByDescending(entry => entry.CreatedAt ?? DateTime.MinValue)
                 .ThenByDescending(entry => entry.FileName, StringComparer.OrdinalIgnoreCase)

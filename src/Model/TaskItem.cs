@@ -43,10 +43,6 @@ namespace Aufgaben.Model
 		public TaskItem()
 		{
 			RecurrencePattern = new RecurrencePattern();
-			RecurrencePattern.PropertyChanged += (_, _) =>
-			{
-			OnPropertyChanged(nameof(RecurrencePattern));
-			};
 		}
 
 		public DateTimeOffset CreatedDate { get => _createdDate; set => SetProperty(ref _createdDate, value); }
@@ -401,7 +397,12 @@ namespace Aufgaben.Model
 		public RecurrencePattern RecurrencePattern
 		{
 			get => _recurrencePattern;
-			set => SetProperty(ref _recurrencePattern, value);
+			set
+			{
+				// Each pattern set here, also a loaded or cloned one, reports its edits as a change of the task.
+				if (SetProperty(ref _recurrencePattern, value) && value != null)
+					value.PropertyChanged += (_, _) => OnPropertyChanged(nameof(RecurrencePattern));
+			}
 		}
 
 		public DateTime? ReminderDate

@@ -31,6 +31,8 @@ namespace Aufgaben.View
             set => SetValue(DateProperty, value);
         }
 
+        private bool _isSplittingDate;
+
         private DateTime? _datePart;
         public DateTime? DatePart
         {
@@ -75,6 +77,9 @@ namespace Aufgaben.View
         {
             if (d is DateTimePicker control)
             {
+                // The parts are set one by one; rebuilding Date in between would push a new day
+                // with the old time to the bound source.
+                control._isSplittingDate = true;
                 if (e.NewValue is DateTime dt)
                 {
                     control.DatePart = dt.Date;
@@ -85,6 +90,7 @@ namespace Aufgaben.View
                     control.DatePart = null;
                     control.TimePart = TimeSpan.Zero;
                 }
+                control._isSplittingDate = false;
                 control.OnPropertyChanged(nameof(TimePickerEnabled));
             }
         }
@@ -95,6 +101,7 @@ namespace Aufgaben.View
         /// </summary>
         private void BuildDate()
         {
+            if (_isSplittingDate) return;
             Date = DatePart.HasValue ? DatePart.Value.Date + TimePart : null;
         }      
     }
