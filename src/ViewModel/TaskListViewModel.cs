@@ -983,18 +983,16 @@ namespace Aufgaben.ViewModel
             }
 
             var isSelectedTask = ReferenceEquals(SelectedTaskItem, taskItem);
+            if (_pendingSaveItem != null && !ReferenceEquals(_pendingSaveItem, taskItem))
+                _repo.Update(_pendingSaveItem);
             if (_immediateWriteProperties.Contains(e.PropertyName ?? string.Empty))
             {
                 _saveDebounceTimer.Stop();
-                if (_pendingSaveItem != null && !ReferenceEquals(_pendingSaveItem, taskItem))
-                    _repo.Update(_pendingSaveItem);
                 _pendingSaveItem = null;
                 _repo.Update(taskItem);
             }
             else
             {
-                if (_pendingSaveItem != null && !ReferenceEquals(_pendingSaveItem, taskItem))
-                    _repo.Update(_pendingSaveItem);
                 _pendingSaveItem = taskItem;
                 _saveDebounceTimer.Stop();
                 _saveDebounceTimer.Start();
