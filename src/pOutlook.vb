@@ -21,8 +21,8 @@ Module pOutlook
         Dim Date1, Date2
         ' The start is dateN at 8 AM and the end is dateM at 4 PM. Both strings become Dates on
         ' assignment, so they must parse in the device culture.
-        Date1 = (FormatDateTime(dateN, 2)) & " 08:00:00 AM"
-        Date2 = (FormatDateTime(dateM, 2)) & " 04:00:00 PM"
+        Date1 = FormatDateTime(dateN, DateFormat.ShortDate) & " 08:00:00 AM"
+        Date2 = FormatDateTime(dateM, DateFormat.ShortDate) & " 04:00:00 PM"
         ' 1 creates an appointment, 2 a task, 3 a contact; any other value creates nothing.
         Select Case was
             Case 1
