@@ -143,7 +143,7 @@ Public Class Form1
         rs.Open("SELECT * FROM [Aufgaben]", cn, 3)
         ' A sample record is added so a new database is not empty on first start.
         rs.AddNew()
-        rs.Fields.Item("datum").Value = FormatDateTime(Now, 2)
+        rs.Fields.Item("datum").Value = FormatDateTime(Now, DateFormat.ShortDate)
         If Sprache = 0 Then
             rs.Fields.Item("subject").Value = "Beispiel"
             rs.Fields.Item("body").Value = "Notizen..."
@@ -180,7 +180,7 @@ Public Class Form1
         z = rs.Count
         ' In Share mode only the first three rows are listed.
         If Share = True And z > 3 Then z = 3
-        datum = FormatDateTime(Now, 2)
+        datum = FormatDateTime(Now, DateFormat.ShortDate)
         For i = 1 To z
             ' Every row of rs has the archiv value of the current tab, so only one list is filled
             ' and row i of that list is row i+1 of rs. Every handler relies on this when it sets
@@ -189,7 +189,7 @@ Public Class Form1
             If rs.Fields.Item("archiv").Value = False Then
                 Dim itm As New ListViewItem
                 ListView1.Items.Add(itm)
-                dat = FormatDateTime(rs.Fields.Item("datum").Value, 2)
+                dat = FormatDateTime(rs.Fields.Item("datum").Value, DateFormat.ShortDate)
                 subj = rs.Fields.Item("subject").Value
                 itm.Text = dat
                 itm.SubItems.Add(subj)
@@ -225,51 +225,51 @@ Public Class Form1
     End Sub
     Sub rsOpen()
         On Error Resume Next
-        Dim oder, q
+        Dim orderBy
         ' Sort codes: 0 date ascending, 1 subject ascending, 2 date descending, 3 subject
         ' descending. No other value adds an order clause.
-        If Sort = 0 Then oder = " ORDER BY [datum] ASC"
-        If Sort = 1 Then oder = " ORDER BY [subject] ASC"
-        If Sort = 2 Then oder = " ORDER BY [datum] DESC"
-        If Sort = 3 Then oder = " ORDER BY [subject] DESC"
+        If Sort = 0 Then orderBy = " ORDER BY [datum] ASC"
+        If Sort = 1 Then orderBy = " ORDER BY [subject] ASC"
+        If Sort = 2 Then orderBy = " ORDER BY [datum] DESC"
+        If Sort = 3 Then orderBy = " ORDER BY [subject] DESC"
         Dim subj As String
         If Such = "*" Or Such = "" Then
             subj = ""
         Else
-            Dim a, Suchx, Suchy, Suchq
+            Dim a, SuchBody, SuchSubject, Suchq
             ' Single quotes are doubled before the text goes into the SQL literal. The space test
             ' below uses the raw text, which holds the same spaces.
             Suchq = Replace(Such, "'", "''")
             a = InStr(Such, " ")
             If a > 0 Then
                 If CheckBox1.Checked = True Then
-                    Suchx = Replace(Suchq, " ", "%' OR [body] LIKE '%")
-                    Suchy = Replace(Suchq, " ", "%' OR [subject] LIKE '%")
+                    SuchBody = Replace(Suchq, " ", "%' OR [body] LIKE '%")
+                    SuchSubject = Replace(Suchq, " ", "%' OR [subject] LIKE '%")
                 Else ' AND
-                    Suchx = Replace(Suchq, " ", "%' AND [body] LIKE '%")
-                    Suchy = Replace(Suchq, " ", "%' AND [subject] LIKE '%")
+                    SuchBody = Replace(Suchq, " ", "%' AND [body] LIKE '%")
+                    SuchSubject = Replace(Suchq, " ", "%' AND [subject] LIKE '%")
                 End If
             Else
-                Suchx = Suchq
-                Suchy = Suchq
+                SuchBody = Suchq
+                SuchSubject = Suchq
             End If
             ' With "milk bread" and AND, this becomes ([subject] LIKE '%milk%' AND [subject] LIKE
             ' '%bread%' OR [body] LIKE '%milk%' AND [body] LIKE '%bread%'). AND binds tighter than
             ' OR, so both words must appear in the same field.
-            subj = " AND ([subject] LIKE '%" & Suchy & "%' OR [body] LIKE '%" & Suchx & "%')"
+            subj = " AND ([subject] LIKE '%" & SuchSubject & "%' OR [body] LIKE '%" & SuchBody & "%')"
         End If
         If Filter = "*" Then
-            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & subj & oder, cn, 3)
+            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & subj & orderBy, cn, 3)
         ElseIf Filter = "h+" Then
             Dim heute
             ' "h+" matches records dated tomorrow or later, compared against the short-date
             ' string.
-            heute = FormatDateTime(DateAdd(DateInterval.Day, 1, Now), 2)
-            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & " AND [datum] >= '" & heute & "'" & subj & oder, cn, 3)
+            heute = FormatDateTime(DateAdd(DateInterval.Day, 1, Now), DateFormat.ShortDate)
+            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & " AND [datum] >= '" & heute & "'" & subj & orderBy, cn, 3)
         Else
             ' Any other Filter value is a short date string set by Button3 and matches that day
             ' only.
-            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & " AND [datum] = '" & Filter & "'" & subj & oder, cn, 3)
+            rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & archiv & " AND [datum] = '" & Filter & "'" & subj & orderBy, cn, 3)
         End If
     End Sub
     Sub openOut()
@@ -284,17 +284,17 @@ Public Class Form1
         Dim val
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim aufgaben As InTheHand.PocketOutlook.OutlookItemCollection = outlookApp.Tasks.Items
-        Dim ordner As InTheHand.PocketOutlook.Task
+        Dim aufgabe As InTheHand.PocketOutlook.Task
         aufgaben.Sort("[Start]", False)
         mouse(11)
         val = 0
-        For Each ordner In aufgaben
+        For Each aufgabe In aufgaben
             val = val + 1
             ' In Share mode only the first three tasks are listed.
             If (Share = True) And (val > 3) Then Exit For
-            dat = FormatDateTime(ordner.StartDate, 2)
-            subj = ordner.Subject
-            Oid = ordner.Oid
+            dat = FormatDateTime(aufgabe.StartDate, DateFormat.ShortDate)
+            subj = aufgabe.Subject
+            Oid = aufgabe.Oid
             ' A start date of 01/01/0001 is treated as no date and shown blank.
             If DateDiff(DateInterval.Day, CType(dat, DateTime), CType("01/01/0001", DateTime)) = 0 Then dat = ""
             Dim itm As New ListViewItem
@@ -305,8 +305,8 @@ Public Class Form1
             ' Copy, Move, the save button and Timer3 read it back to fetch the task.
             itm.SubItems.Add(Oid)
             itm.ImageIndex = 4
-        Next ordner
-        ordner.Dispose()
+        Next aufgabe
+        aufgabe.Dispose()
         aufgaben.Dispose()
         outlookApp.Dispose()
         Power = True
@@ -331,9 +331,7 @@ Public Class Form1
         ' >= 1 (320x240 gives 1.33), it is pinned to the top.
         Panel4.Left = (Width - Panel4.Width) / 2
         Panel4.Top = (Height - Panel4.Height) / 3
-        Dim b
-        b = Width / Height
-        If b >= 1 Then Panel4.Top = 0
+        If Width / Height >= 1 Then Panel4.Top = 0
         Panel4.Visible = True
         InputPanel1.Enabled = True
         TextBox4.Focus()
@@ -356,18 +354,18 @@ Public Class Form1
         Dim list As ListView
         If TabControl1.SelectedIndex = 0 Then list = ListView1
         If TabControl1.SelectedIndex = 1 Then list = ListView2
-        Dim bettreff As String, a
+        Dim betreff As String, a
         a = list.SelectedIndices(0) + 1
         rs.AbsolutePosition = a
         InputPanel1.Enabled = True
-        If Sprache = 0 Then bettreff = InputBox("Ändern Sie den Betreff:", "Ändern...", list.Items.Item(a - 1).SubItems(1).Text)
-        If Sprache = 1 Then bettreff = InputBox("Change the subject:", "Change...", list.Items.Item(a - 1).SubItems(1).Text)
+        If Sprache = 0 Then betreff = InputBox("Ändern Sie den Betreff:", "Ändern...", list.Items.Item(a - 1).SubItems(1).Text)
+        If Sprache = 1 Then betreff = InputBox("Change the subject:", "Change...", list.Items.Item(a - 1).SubItems(1).Text)
         ' An empty subject, which is also what a cancelled InputBox returns, leaves the record
         ' unchanged.
-        If bettreff = "" Then InputPanel1.Enabled = False : Exit Sub
-        rs.Fields.Item("subject").Value = bettreff
+        If betreff = "" Then InputPanel1.Enabled = False : Exit Sub
+        rs.Fields.Item("subject").Value = betreff
         rs.Update()
-        list.Items.Item(a - 1).SubItems(1).Text = bettreff
+        list.Items.Item(a - 1).SubItems(1).Text = betreff
         InputPanel1.Enabled = False
     End Sub
     Private Sub TabControl1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
@@ -422,8 +420,6 @@ Public Class Form1
         rs.Close()
         cn.Close()
         rs = Nothing
-        Dim b
-        b = Nothing
         System.IO.File.Delete(dropfile)
         createDB()
         openDB()
@@ -469,9 +465,7 @@ Public Class Form1
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
         Panel1.Left = (Width - Panel1.Width) / 2
         Panel1.Top = (Height - Panel1.Height) / 2
-        Dim b
-        b = Width / Height
-        If b >= 1 Then Panel1.Top = 0
+        If Width / Height >= 1 Then Panel1.Top = 0
         Panel1.Visible = True
         neu = False
     End Sub
@@ -482,7 +476,7 @@ Public Class Form1
     Private Sub MonthCalendar1_DateSelected(ByVal sender As System.Object, ByVal e As OpenNETCF.Windows.Forms.DateRangeEventArgs) Handles MonthCalendar1.DateSelected
         On Error Resume Next
         If Power2 = False Then Exit Sub
-        Dim a, gg, g
+        Dim a, datum, g
         If TabControl1.SelectedIndex = 0 Then g = ListView1.SelectedIndices(0) + 1
         If TabControl1.SelectedIndex = 1 Then g = ListView2.SelectedIndices(0) + 1
         ' On the Outlook tab the chosen date creates a new Outlook task instead of changing a
@@ -493,17 +487,17 @@ Public Class Form1
         End If
         rs.AbsolutePosition = g
         InputPanel1.Enabled = True
-        gg = e.Start
-        rs.Fields.Item("datum").Value = gg
+        datum = e.Start
+        rs.Fields.Item("datum").Value = datum
         rs.Update()
-        If TabControl1.SelectedIndex = 0 Then ListView1.Items.Item(g - 1).Text = gg
-        If TabControl1.SelectedIndex = 1 Then ListView2.Items.Item(g - 1).Text = gg
-        a = FormatDateTime(Now, 2)
+        If TabControl1.SelectedIndex = 0 Then ListView1.Items.Item(g - 1).Text = datum
+        If TabControl1.SelectedIndex = 1 Then ListView2.Items.Item(g - 1).Text = datum
+        a = FormatDateTime(Now, DateFormat.ShortDate)
         If TabControl1.SelectedIndex = 0 Then
             Dim d As Integer
             ' Here the difference runs from today to the new date, the reverse of openDB. The
             ' signs are swapped so the icons match: a past date gives d < 0 and icon 0.
-            d = DateDiff(DateInterval.Day, CType(a, DateTime), CType(gg, DateTime))
+            d = DateDiff(DateInterval.Day, CType(a, DateTime), CType(datum, DateTime))
             If d < 0 Then ListView1.Items.Item(g - 1).ImageIndex = 0
             If d = 0 Then ListView1.Items.Item(g - 1).ImageIndex = 1
             If d > 0 Then ListView1.Items.Item(g - 1).ImageIndex = 2
@@ -555,9 +549,9 @@ Public Class Form1
     End Sub
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         If RadioButton1.Checked = True Then Filter = "*"
-        If RadioButton2.Checked = True Then Filter = FormatDateTime(Now, 2)
-        If RadioButton3.Checked = True Then Filter = FormatDateTime(DateAdd(DateInterval.Day, 1, Now), 2)
-        If RadioButton4.Checked = True Then Filter = FormatDateTime(DateAdd(DateInterval.Day, -1, Now), 2)
+        If RadioButton2.Checked = True Then Filter = FormatDateTime(Now, DateFormat.ShortDate)
+        If RadioButton3.Checked = True Then Filter = FormatDateTime(DateAdd(DateInterval.Day, 1, Now), DateFormat.ShortDate)
+        If RadioButton4.Checked = True Then Filter = FormatDateTime(DateAdd(DateInterval.Day, -1, Now), DateFormat.ShortDate)
         If RadioButton5.Checked = True Then Filter = "h+"
         Panel2.Visible = False
         openDB()
@@ -585,18 +579,14 @@ Public Class Form1
         If TabControl1.SelectedIndex = 2 Then Exit Sub
         Panel2.Left = (Width - Panel2.Width) / 2
         Panel2.Top = (Height - Panel2.Height) / 2
-        Dim b
-        b = Width / Height
-        If b >= 1 Then Panel2.Top = 0
+        If Width / Height >= 1 Then Panel2.Top = 0
         Panel2.Visible = True
     End Sub
     Private Sub MenuItem9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem9.Click
         If TabControl1.SelectedIndex = 2 Then Exit Sub
         Panel3.Left = (Width - Panel3.Width) / 2
         Panel3.Top = (Height - Panel3.Height) / 3
-        Dim b
-        b = Width / Height
-        If b >= 1 Then Panel3.Top = 0
+        If Width / Height >= 1 Then Panel3.Top = 0
         Panel3.Visible = True
         InputPanel1.Enabled = True
         TextBox3.Focus()
@@ -611,7 +601,7 @@ Public Class Form1
         Panel3.Visible = False
     End Sub
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        Such = (TextBox3.Text)
+        Such = TextBox3.Text
         InputPanel1.Enabled = False
         Panel3.Visible = False
         openDB()
@@ -627,7 +617,7 @@ Public Class Form1
         On Error Resume Next
         If Power2 = False Then Exit Sub
         Power = False
-        Dim a, b As Integer
+        Dim b As Integer
         Dim list As ListView
         If TabControl1.SelectedIndex = 0 Then list = ListView1
         If TabControl1.SelectedIndex = 1 Then list = ListView2
@@ -650,9 +640,9 @@ Public Class Form1
         If TabControl1.SelectedIndex = 0 Then rs.Fields.Item("body").Value = TextBox1.Text : rs.Update()
         If TabControl1.SelectedIndex = 1 Then rs.Fields.Item("body").Value = TextBox2.Text : rs.Update()
         If TabControl1.SelectedIndex = 2 Then
-            Dim Xd, Oid
-            Xd = ListView3.SelectedIndices(0)
-            Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+            Dim index, Oid
+            index = ListView3.SelectedIndices(0)
+            Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
             Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
             ' On the Outlook tab the notes are saved into the task found by its hidden OID.
             Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
@@ -685,11 +675,10 @@ Public Class Form1
         ' A missing or unreadable ini file leaves the menu setting as it is.
         On Error Resume Next
         Pfad = apath()
-        Pfad = apath()
         Dim file As System.IO.StreamReader, tpfad
         tpfad = Pfad & "aufgaben.ini"
         file = System.IO.File.OpenText(tpfad)
-        MenuItem13.Checked = CType((file.ReadLine()), Boolean)
+        MenuItem13.Checked = CType(file.ReadLine(), Boolean)
         file.Close()
         ToolBarButton1.Visible = Not MenuItem13.Checked
     End Sub
@@ -705,32 +694,31 @@ Public Class Form1
     Private Sub MenuItem18_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem18.Click
         On Error Resume Next
         Refresh()
-        On Error Resume Next
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim aufgaben As InTheHand.PocketOutlook.OutlookItemCollection = outlookApp.Tasks.Items
-        Dim ordner As InTheHand.PocketOutlook.Task
+        Dim aufgabe As InTheHand.PocketOutlook.Task
         aufgaben.Sort("[Start]", False)
         Dim d
-        If Sprache = 0 Then d = MsgBox("Wollen Sie alle " & CType(aufgaben.Count, Integer) & " Aufgaben importieren?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Import...")
-        If Sprache = 1 Then d = MsgBox("Would you like import all " & CType(aufgaben.Count, Integer) & " Tasks?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Import...")
+        If Sprache = 0 Then d = MsgBox("Wollen Sie alle " & aufgaben.Count & " Aufgaben importieren?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Import...")
+        If Sprache = 1 Then d = MsgBox("Would you like import all " & aufgaben.Count & " Tasks?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Import...")
         If d = MsgBoxResult.No Then Exit Sub
         Refresh()
         mouse(11)
-        Dim dat, subj, Oid
-        For Each ordner In aufgaben
+        Dim dat, subj, body
+        For Each aufgabe In aufgaben
             ' Every task is imported regardless of Share mode, and the task body goes into the
             ' notes field.
-            dat = ordner.StartDate
-            subj = ordner.Subject
-            Oid = ordner.Body
+            dat = aufgabe.StartDate
+            subj = aufgabe.Subject
+            body = aufgabe.Body
             rs.AddNew()
             rs.Fields.Item("datum").Value = dat
             rs.Fields.Item("subject").Value = subj
-            rs.Fields.Item("body").Value = Oid
+            rs.Fields.Item("body").Value = body
             rs.Fields.Item("archiv").Value = False
             rs.Update()
-        Next ordner
-        ordner.Dispose()
+        Next aufgabe
+        aufgabe.Dispose()
         aufgaben.Dispose()
         outlookApp.Dispose()
         ' Search and filter are reset to "*" so the imported records are visible after the reload.
@@ -753,7 +741,7 @@ Public Class Form1
         ' creates the task once a date is chosen.
         If TabControl1.SelectedIndex <> 2 Then
             subj = TextBox4.Text
-            datum = FormatDateTime(Now, 2)
+            datum = FormatDateTime(Now, DateFormat.ShortDate)
             ' New records get today's date, then the date panel opens with neu set so the user can
             ' pick the date. The new row is selected so the chosen date is applied to it.
             If TabControl1.SelectedIndex = 0 Then archive = False : list = ListView1 : img = 1
@@ -774,8 +762,7 @@ Public Class Form1
         InputPanel1.Enabled = False
         Panel1.Left = (Width - Panel1.Width) / 2
         Panel1.Top = (Height - Panel1.Height) / 2
-        subj = (Width / Height)
-        If subj >= 1 Then Panel1.Top = 0
+        If Width / Height >= 1 Then Panel1.Top = 0
         Panel1.Visible = True
         neu = True
     End Sub
@@ -866,9 +853,9 @@ Public Class Form1
     End Sub
     Private Sub MenuItem24_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem24.Click
         On Error Resume Next
-        Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = ListView3.SelectedIndices(0)
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         itm.Display()
@@ -877,9 +864,9 @@ Public Class Form1
     End Sub
     Private Sub MenuItem26_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem26.Click
         On Error Resume Next
-        Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = ListView3.SelectedIndices(0)
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         Dim a
@@ -887,15 +874,15 @@ Public Class Form1
         If Sprache = 1 Then a = MsgBox("Would you like delete this entry?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete...")
         If a = MsgBoxResult.No Then Exit Sub
         itm.Delete()
-        ListView3.Items.RemoveAt(Xd)
+        ListView3.Items.RemoveAt(index)
         itm.Dispose()
         outlookApp.Dispose()
     End Sub
     Private Sub MenuItem25_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem25.Click
         On Error Resume Next
-        Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = ListView3.SelectedIndices(0)
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         ' The task stays in Outlook; only a copy goes into the current records.
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
@@ -910,9 +897,9 @@ Public Class Form1
     End Sub
     Private Sub MenuItem27_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem27.Click
         On Error Resume Next
-        Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = ListView3.SelectedIndices(0)
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         rs.AddNew()
@@ -923,16 +910,16 @@ Public Class Form1
         rs.Update()
         ' The record is written to the archive before the task is deleted from Outlook.
         itm.Delete()
-        ListView3.Items.RemoveAt(Xd)
+        ListView3.Items.RemoveAt(index)
         itm.Dispose()
         outlookApp.Dispose()
     End Sub
     Private Sub ListView3_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles ListView3.ItemCheck
         On Error Resume Next
         If VersionOS() <= 2003 Then Exit Sub
-        Dim Xd, Oid
-        Xd = e.Index
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = e.Index
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         rs.AddNew()
@@ -943,7 +930,7 @@ Public Class Form1
         rs.Update()
         itm.Delete()
         ' ItemCheck comes before the item changes, so the row leaves the list once the check has finished.
-        BeginInvoke(New Action(Of Integer)(AddressOf ListView3.Items.RemoveAt), Xd)
+        BeginInvoke(New Action(Of Integer)(AddressOf ListView3.Items.RemoveAt), index)
         itm.Dispose()
         outlookApp.Dispose()
     End Sub
@@ -964,29 +951,25 @@ Public Class Form1
         cn.Close()
         Pfad = apath()
         dropfile = Pfad & "aufgaben.cdb"
-        Dim nodb
         ' Without a database file, txt is left as it was and only the Outlook list is loaded.
-        If System.IO.File.Exists(dropfile) = False Then nodb = True : openOut() : Exit Sub
+        If System.IO.File.Exists(dropfile) = False Then openOut() : Exit Sub
         rs = New InTheHand.AdoceNet.Recordset
         cn = New InTheHand.AdoceNet.Connection
         cn.Open(dropfile)
-        Dim a, b
-        a = FormatDateTime(Now, 2)
-        b = FormatDateTime(DateAdd(DateInterval.Day, 1, Now), 2)
+        Dim a
+        a = FormatDateTime(Now, DateFormat.ShortDate)
         rs.Open("SELECT * FROM [Aufgaben] WHERE [archiv] = " & False & " AND [datum] >= '" & a & "' ORDER BY [datum] ASC", cn, 3)
         Dim z
         z = rs.Count
         txt = ""
-        Dim datum As String = FormatDateTime(Now, 2)
-        Dim ret As String = Chr(13) & Chr(10)
         Dim i
         For i = 1 To z
             rs.AbsolutePosition = i
             Dim dat, subj
-            dat = FormatDateTime(rs.Fields.Item("datum").Value, 2)
+            dat = FormatDateTime(rs.Fields.Item("datum").Value, DateFormat.ShortDate)
             subj = rs.Fields.Item("subject").Value
             txt = txt & dat & " " & subj
-            If i < z Then txt = txt & ret
+            If i < z Then txt = txt & vbCrLf
         Next
     End Sub
     Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
@@ -1051,9 +1034,9 @@ Public Class Form1
         On Error Resume Next
         Timer3.Enabled = False
         Power = False
-        Dim Xd, Oid
-        Xd = ListView3.SelectedIndices(0)
-        Oid = ListView3.Items.Item(Xd).SubItems.Item(2).Text
+        Dim index, Oid
+        index = ListView3.SelectedIndices(0)
+        Oid = ListView3.Items.Item(index).SubItems.Item(2).Text
         Dim outlookApp As New InTheHand.PocketOutlook.OutlookApplication
         Dim itm As InTheHand.PocketOutlook.Task = outlookApp.GetItemFromOid(Oid, InTheHand.PocketOutlook.ItemType.Task)
         TextBox5.Text = itm.Body
