@@ -219,7 +219,7 @@ namespace Aufgaben.View
         {
             // Maps the clicked element, such as the text inside an item, to its ListBoxItem.
             // Clicks outside any item give null and are ignored.
-            var container = ItemsControl.ContainerFromElement((ItemsControl)ListBoxTagSuggestions, e.OriginalSource as DependencyObject) as ListBoxItem;
+            var container = ItemsControl.ContainerFromElement(ListBoxTagSuggestions, e.OriginalSource as DependencyObject) as ListBoxItem;
             if ((container?.DataContext as string) is { } tag)
             {
                 CommitTag(tag);
