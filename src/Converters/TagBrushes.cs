@@ -13,13 +13,13 @@ namespace Aufgaben.Converters
         public static SolidColorBrush Background(string? tag)
         {
             // Without a current TagColorService, every tag gets the default color #4A90D9.
-            string hex = TagColorService.Current?.GetEffectiveColor(tag) ?? "#4A90D9";
+            string hex = TagColorService.Current?.GetEffectiveColor(tag) ?? TagColorService.DefaultColor;
             return FromHex(hex);
         }
 
         public static SolidColorBrush Foreground(string? tag)
         {
-            string hex = TagColorService.Current?.GetEffectiveColor(tag) ?? "#4A90D9";
+            string hex = TagColorService.Current?.GetEffectiveColor(tag) ?? TagColorService.DefaultColor;
             return FromHex(TagColorService.GetForegroundColor(hex));
         }
 
@@ -27,7 +27,7 @@ namespace Aufgaben.Converters
         {
             // Strings that IsValidColor rejects, including null, fall back to the default color
             // before parsing.
-            string normalized = TagColorService.IsValidColor(hex) ? hex! : "#4A90D9";
+            string normalized = TagColorService.IsValidColor(hex) ? hex! : TagColorService.DefaultColor;
 
             // The lock guards the shared dictionary when brushes are requested from several
             // threads.
