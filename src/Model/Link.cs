@@ -1,5 +1,4 @@
 using Aufgaben.Base;
-using Aufgaben.Model;
 using Aufgaben.ViewModel;
 using System;
 

@@ -1,5 +1,3 @@
-using Aufgaben.Model;
-
 namespace Aufgaben.Model;
 
 public static class TasksFactory
