@@ -258,7 +258,6 @@ namespace Aufgaben
 						// but we need to ensure the view stays sorted if properties change.
 						// The CollectionViewSource.GetDefaultView is already used in the view,
 						// so re-sorting here ensures the context is maintained.
-						var cvs = CollectionViewSource.GetDefaultView(DueReminders);
 						_isDirty = false;
 						UpdateSorting();
 					}
