@@ -65,8 +65,7 @@ public sealed class LiteDbTaskRepository : ITaskRepository, ITaskTemplateReposit
         // Removal from the cache uses reference equality and happens even if the database delete
         // fails.
         Tasks.Remove(item);
-        var id = item.TaskId;
-        var deleted = _col.Delete(id);
+        var deleted = _col.Delete(item.TaskId);
         if (deleted)
             TaskDeleted?.Invoke(this, item);
         return deleted;
