@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Windows.Data;
 using Aufgaben.Converters;
 using Aufgaben.Model;
-using Aufgaben.ViewModel;
 
 
 namespace Aufgaben.ViewModel

@@ -3,7 +3,6 @@ using System.Threading.Tasks;
 using Aufgaben.Base;
 using Aufgaben.Classes;
 using Aufgaben.Model;
-using Aufgaben.ViewModel;
 using LiteDB;
 
 namespace Aufgaben.ViewModel
