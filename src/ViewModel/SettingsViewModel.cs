@@ -26,7 +26,7 @@ namespace Aufgaben.ViewModel
         private UpdateService? _updateService;
         private bool _isCheckingForUpdate;
         #region Attribute
-        private Settings? db = null;
+        private Settings? _settings = null;
         #endregion
 
         #region constructor
@@ -65,8 +65,8 @@ namespace Aufgaben.ViewModel
         /// </summary>
         public Settings? Settings
         {
-            get => db;
-            set => SetProperty(ref db, value, nameof(Settings));
+            get => _settings;
+            set => SetProperty(ref _settings, value, nameof(Settings));
         }
         public RelayCommand ImportCommand { get; }
         public RelayCommand OpenBackupFolderCommand { get; }
