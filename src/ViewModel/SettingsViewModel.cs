@@ -243,7 +243,7 @@ namespace Aufgaben.ViewModel
         {
             // The active window is preferred so dialogs stay in front of the settings window. If
             // no window is active, the main window is used, which may itself be null.
-            return System.Linq.Enumerable.FirstOrDefault(System.Linq.Enumerable.OfType<Window>(Application.Current!.Windows), w => w.IsActive)
+            return Application.Current!.Windows.OfType<Window>().FirstOrDefault(w => w.IsActive)
                 ?? Application.Current!.MainWindow;
         }
         #endregion
