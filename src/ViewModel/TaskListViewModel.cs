@@ -388,11 +388,11 @@ namespace Aufgaben.ViewModel
         private void ExportToPlainText()
         {
             const string separatorLine = "------------------------------------------------------------------------";
-            var encoding = Environment.NewLine;
+            var newLine = Environment.NewLine;
 
             // Exports only what the view currently shows, in its filtered and sorted order.
-            var sb = TasksView?.Cast<TaskItem>().Select(t => t.ExportToText()) ?? [];
-            Clipboard.SetText(string.Join($"{encoding}{separatorLine}{encoding}", sb));
+            var taskTexts = TasksView?.Cast<TaskItem>().Select(t => t.ExportToText()) ?? [];
+            Clipboard.SetText(string.Join($"{newLine}{separatorLine}{newLine}", taskTexts));
             MessageBox.Show("Aufgaben wurden in die Zwischenablage kopiert.", "Export erfolgreich", MessageBoxButton.OK, MessageBoxImage.Information);
         }
 
